@@ -1,0 +1,80 @@
+Partial Public Class MainForm
+    Dim SecondCount As Integer
+    Dim FirstCount As Integer
+    Dim ThirdCount As Integer
+    ''' <summary>
+    ''' Decimal keeps amounts exact: 0.1 + 0.2 gives 0.3, not a binary approximation.
+    ''' </summary>
+    Dim FirstValue As Decimal
+    Dim SecondValue As Decimal
+
+    ''' <summary>
+    ''' Returns the result without storing it; FirstValue changes only if the caller assigns it.
+    ''' </summary>
+    Private Function AddAmount(ByVal value As Decimal) As Decimal
+        AddAmount = FirstValue + value
+    End Function
+
+    Private Function SubtractAmount(ByVal value As Decimal) As Decimal
+        SubtractAmount = FirstValue - value
+    End Function
+
+    Private Function TakeAmount(ByVal value As Decimal) As Decimal
+        TakeAmount = FirstValue - value
+    End Function
+
+    Private Sub ClearButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ClearButton.Click
+        InputTextBox.Clear()
+        ' Puts the caret back in the input box so the next amount can be typed at once.
+        InputTextBox.Focus()
+    End Sub
+
+    Private Sub ClearMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ClearMenuItem.Click
+        InputTextBox.Clear()
+        InputTextBox.Focus()
+    End Sub
+
+    Private Sub StatisticsMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles StatisticsMenuItem.Click
+        Dim message As String
+        ' A zero total shows the short message instead of the counts.
+        If FirstValue <> 0 Then
+            message = "" & FirstCount.ToString() & Environment.NewLine & "" & SecondCount.ToString() & Environment.NewLine & "" & ThirdCount.ToString() & Environment.NewLine & Environment.NewLine & "" & FirstValue.ToString("")
+            MessageBox.Show(message, "", MessageBoxButtons.OK)
+        Else
+            message = ""
+            MessageBox.Show(message, "", MessageBoxButtons.OK)
+        End If
+    End Sub
+
+    Private Sub AboutMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles AboutMenuItem.Click
+        Dim message As String
+        message = "" & Environment.NewLine & Environment.NewLine & "" & Environment.NewLine & "" & Environment.NewLine & "" & Environment.NewLine & ""
+        MessageBox.Show(message, "", MessageBoxButtons.OK)
+    End Sub
+
+    Private Sub ExitMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ExitMenuItem.Click
+        Me.Close()
+    End Sub
+
+    Private Sub FontMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles FontMenuItem.Click
+        Dim fontChooser As FontDialog = FontDialog1
+        ' Presetting the current font means a cancelled dialog writes back the same font, so both
+        ' boxes keep it.
+        fontChooser.Font = InputTextBox.Font
+        fontChooser.ShowDialog()
+        InputTextBox.Font = fontChooser.Font
+        OutputBox.Font = fontChooser.Font
+        fontChooser = Nothing
+    End Sub
+
+    Private Sub ColorMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ColorMenuItem.Click
+        Dim colorChooser As ColorDialog = ColorDialog1
+        ' As with the font, a cancelled dialog leaves the current colour in place.
+        colorChooser.Color = InputTextBox.BackColor
+        colorChooser.ShowDialog()
+        InputTextBox.BackColor = colorChooser.Color
+        OutputBox.BackColor = colorChooser.Color
+        colorChooser = Nothing
+    End Sub
+
+End Class

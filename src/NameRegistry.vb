@@ -1,0 +1,82 @@
+Partial Public NotInheritable Class NameRegistry
+
+    ''' <summary>
+    ''' The Equals steps compare only bn() and Id, so Code, Name and Data play no part in equality.
+    ''' </summary>
+    Public Code As UInteger
+    Public Name As String
+    Public Data As Object
+    Public Id As UInteger
+    Public Shared AllKeys As List(Of String)
+    Public Shared MainKeys As List(Of String)
+    Public Shared ExtraKeys As List(Of String)
+
+    Shared Function EqualsReturnTrue(ByRef state As Integer, ByRef auxState As Integer, ByRef returnStack As Integer(), ByRef result As Boolean, ByRef matches As Boolean, ByRef returnValue As Boolean, left As NameRegistry, right As NameRegistry) As Boolean
+
+        result = True
+        returnValue = result
+
+        state = 0
+        Return returnValue
+    End Function
+
+    Shared Function EqualsReturnResult(ByRef state As Integer, ByRef auxState As Integer, ByRef returnStack As Integer(), ByRef result As Boolean, ByRef matches As Boolean, ByRef returnValue As Boolean, left As NameRegistry, right As NameRegistry) As Boolean
+        returnValue = result
+        state = 0
+        Return returnValue
+    End Function
+
+
+    ''' <summary>
+    ''' Each call replaces all three shared lists with new instances, so references taken earlier
+    ''' keep the old contents.
+    ''' </summary>
+    Shared Sub InitializeKeyLists(ByRef state As Integer, ByRef auxState As Integer, ByRef returnStack As Integer())
+
+        ' AllKeys holds four keys of its own, then all 11 MainKeys entries, then all 3 ExtraKeys
+        ' entries, in the same order, for 4 + 11 + 3 = 18 entries. A key changed in MainKeys or
+        ' ExtraKeys needs the same change here.
+        AllKeys = New List(Of String)({setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264497), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264486), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264495), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264276), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264261), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264266), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264307), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264296), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264297), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264350), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264327), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264332), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264381), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264354), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264363), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567265184), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567265153), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567265206)})
+        MainKeys = New List(Of String)({setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264261), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264266), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264307), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264296), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264297), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264350), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264327), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264332), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264381), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264354), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264363)})
+        ExtraKeys = New List(Of String)({setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567265184), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567265153), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567265206)})
+        state = 2
+    End Sub
+
+    Shared Function GetName(ByRef state As Integer, ByRef auxState As Integer, ByRef returnStack As Integer(), ByRef value As String, registry As NameRegistry) As String
+
+        value = registry.Name
+        state = 0
+        Return value
+    End Function
+
+
+    Shared Function EqualsCompare(ByRef state As Integer, ByRef auxState As Integer, ByRef returnStack As Integer(), ByRef result As Boolean, ByRef matches As Boolean, ByRef returnValue As Boolean, left As NameRegistry, right As NameRegistry) As Boolean
+        ' Result starts False, so a step that only copies result returns False when there is no
+        ' match.
+        result = False
+
+        ' And evaluates both sides. If left or right is Nothing, this throws
+        ' NullReferenceException.
+        matches = ((left.bn() = right.bn()) And (left.Id = right.Id))
+
+        If matches Then
+            state = 5
+        Else
+            state = 6
+        End If
+
+        ' This False is not the answer; only a step that sets state to 0 gives it.
+        Return False
+    End Function
+
+    Shared Function GetData(ByRef state As Integer, ByRef auxState As Integer, ByRef returnStack As Integer(), ByRef stream As IO.MemoryStream, registry As NameRegistry) As IO.MemoryStream
+
+        ' Nothing passes through as Nothing, and any other value that is not a MemoryStream throws
+        ' InvalidCastException. The caller gets the stored stream itself, so reading it moves its
+        ' Position for later callers too.
+        stream = DirectCast(registry.Data, IO.MemoryStream)
+        state = 0
+        Return stream
+    End Function
+
+End Class

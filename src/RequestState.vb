@@ -1,0 +1,226 @@
+Imports System.Globalization
+Imports System.IO
+Imports System.Net
+Imports System.Xml
+
+''' <summary>
+''' Holds the lifecycle of one web request. IsBusy is set when a request starts and cleared only
+''' after its response has been parsed. IsCompleted is set at that same point. Each shared method is
+''' one step: it writes the next step number into state, and 0 marks a finished call whose return
+''' value is the result.
+''' </summary>
+Public NotInheritable Class RequestState
+    Inherits RequestBase
+
+    Public Request As Object
+    Public Response As Object
+    Public ResponseStream As Object
+    Public IsBusy As Boolean
+    Public IsCompleted As Boolean
+
+    Public Shared Function EndResponse(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef completed As Boolean, ByRef records As RecordBase(), ByVal owner As RequestState, ByVal asyncResult As IAsyncResult) As RecordBase()
+        ' The XML must be fully read into records before the stream is disposed a few lines down,
+        ' because the reader pulls its data from that stream.
+        owner.Response = DirectCast(owner.Request, WebRequest).EndGetResponse(asyncResult)
+        owner.ResponseStream = DirectCast(owner.Response, WebResponse).GetResponseStream()
+        records = DirectCast(UseStdAsciiRulesDelayPromise(DirectCast(owner.ResponseStream, Stream)), RecordBase())
+        DirectCast(owner.ResponseStream, Stream).Dispose()
+        ' Clearing Request and Response stops the finished objects from being held. IsCompleted is
+        ' set before IsBusy is cleared.
+        owner.Response = Nothing
+        owner.Request = Nothing
+        owner.IsCompleted = True
+        owner.IsBusy = False
+        state = 0
+        Return records
+    End Function
+
+    Public Shared Function CopyReader(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByVal failure As Exception, ByRef records As List(Of RecordBase), ByRef sourceReader As XmlReader, ByRef reader As XmlReader, ByRef nodeType As XmlNodeType, ByRef nodeName As String, ByRef hasNode As Boolean, ByRef result As RecordBase(), ByVal stream As Stream) As RecordBase()
+        ' reader and sourceReader refer to the same object. Only sourceReader is disposed later,
+        ' so this alias needs no cleanup of its own.
+        reader = sourceReader
+        state = 21
+        Return Nothing
+    End Function
+
+    Public Shared Function ReadNextNode(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByVal failure As Exception, ByRef records As List(Of RecordBase), ByRef sourceReader As XmlReader, ByRef reader As XmlReader, ByRef nodeType As XmlNodeType, ByRef nodeName As String, ByRef hasNode As Boolean, ByRef result As RecordBase(), ByVal stream As Stream) As RecordBase()
+        ' Read returns False at the end of the document, which leaves the loop through step 22.
+        hasNode = reader.Read()
+        state = If(hasNode, 16, 22)
+        Return Nothing
+    End Function
+
+    Public Shared Function CheckKey(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasFirst As Boolean, ByRef hasSecond As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal firstValue As Integer, ByVal secondValue As Integer, ByVal keyText As String, ByVal owner As RequestState, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
+        ' A Nothing key is left out of the query entirely. An empty string is still appended.
+        hasKey = keyText IsNot Nothing
+        state = If(hasKey, 7, 8)
+        Return Nothing
+    End Function
+
+    Public Shared Function AppendFirstValue(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasFirst As Boolean, ByRef hasSecond As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal firstValue As Integer, ByVal secondValue As Integer, ByVal keyText As String, ByVal owner As RequestState, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
+        ' Only non-negative values are added, and zero counts. InvariantCulture keeps the text
+        ' independent of the user's regional settings.
+        query = String.Concat(query, String.Format(CultureInfo.InvariantCulture, setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567266384), firstValue))
+        hasSecond = secondValue >= 0
+        state = If(hasSecond, 5, 6)
+        Return Nothing
+    End Function
+
+    Public Shared Function CheckElementName(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByVal failure As Exception, ByRef records As List(Of RecordBase), ByRef sourceReader As XmlReader, ByRef reader As XmlReader, ByRef nodeType As XmlNodeType, ByRef nodeName As String, ByRef hasNode As Boolean, ByRef result As RecordBase(), ByVal stream As Stream) As RecordBase()
+        nodeName = reader.Name
+        ' Only elements whose name equals this value become records. All others are passed over.
+        state = If(nodeName = setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567267210), 20, 19)
+        Return Nothing
+    End Function
+
+    Public Shared Function AppendKeyAndBuildUri(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasFirst As Boolean, ByRef hasSecond As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal firstValue As Integer, ByVal secondValue As Integer, ByVal keyText As String, ByVal owner As RequestState, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
+        ' EscapeDataString percent-encodes reserved characters, so the key cannot break the query.
+        ' For example, "a b&c" becomes "a%20b%26c".
+        query = String.Concat(query, String.Format(CultureInfo.InvariantCulture, setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567266415), Uri.EscapeDataString(keyText)))
+        ' This drops the final character of the assembled query. The query must be non-empty here,
+        ' or Remove(-1) throws ArgumentOutOfRangeException.
+        query = query.Remove(query.Length - 1)
+        requestUri = New Uri([Module].bb(owner), String.Concat(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567263238), query))
+        ' The busy flag decides the next step. BeginRequest is the step that sets it.
+        isBusy = owner.IsBusy
+        state = If(isBusy, 9, 10)
+        Return Nothing
+    End Function
+
+    Public Shared Function CheckCompleted(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef completed As Boolean, ByRef records As RecordBase(), ByVal owner As RequestState, ByVal asyncResult As IAsyncResult) As RecordBase()
+        completed = owner.IsCompleted
+        state = If(completed, 12, 13)
+        Return Nothing
+    End Function
+
+    Public Shared Function CheckNodeType(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByVal failure As Exception, ByRef records As List(Of RecordBase), ByRef sourceReader As XmlReader, ByRef reader As XmlReader, ByRef nodeType As XmlNodeType, ByRef nodeName As String, ByRef hasNode As Boolean, ByRef result As RecordBase(), ByVal stream As Stream) As RecordBase()
+        nodeType = reader.NodeType
+        ' Text, whitespace and end tags are skipped. Only element nodes go on to the name check.
+        state = If(nodeType = XmlNodeType.Element, 18, 17)
+        Return Nothing
+    End Function
+
+    Public Shared Function DisposeReaderAndReturn(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByVal failure As Exception, ByRef records As List(Of RecordBase), ByRef sourceReader As XmlReader, ByRef reader As XmlReader, ByRef nodeType As XmlNodeType, ByRef nodeName As String, ByRef hasNode As Boolean, ByRef result As RecordBase(), ByVal stream As Stream) As RecordBase()
+        ' The reader is disposed before the return state is popped, so it is closed whichever step
+        ' comes next.
+        DirectCast(sourceReader, IDisposable).Dispose()
+        ' A Nothing stack goes to step 1 and an empty stack to step 26. Otherwise the head is
+        ' popped: {26, 4} sets state 26 and leaves {4}.
+        If returnStack Is Nothing Then
+            state = 1
+            Return Nothing
+        End If
+        If returnStack.Length = 0 Then
+            state = 26
+            Return Nothing
+        End If
+        state = returnStack(0)
+        ' New Integer(n - 2) creates n - 1 elements, so a one-element stack becomes an empty
+        ' array, not Nothing.
+        Dim remaining As Integer() = New Integer(returnStack.Length - 2) {}
+        Array.Copy(returnStack, 1, remaining, 0, remaining.Length)
+        returnStack = remaining
+        Return Nothing
+    End Function
+
+    Public Shared Function BuildUri(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasFirst As Boolean, ByRef hasSecond As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal firstValue As Integer, ByVal secondValue As Integer, ByVal keyText As String, ByVal owner As RequestState, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
+        ' The same trimming rule applies when no key was appended: an empty query here makes
+        ' Remove throw.
+        query = query.Remove(query.Length - 1)
+        requestUri = New Uri([Module].bb(owner), String.Concat(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567263238), query))
+        isBusy = owner.IsBusy
+        state = If(isBusy, 9, 10)
+        Return Nothing
+    End Function
+
+    Public Shared Function CheckSecondValue(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasFirst As Boolean, ByRef hasSecond As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal firstValue As Integer, ByVal secondValue As Integer, ByVal keyText As String, ByVal owner As RequestState, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
+        hasSecond = secondValue >= 0
+        state = If(hasSecond, 5, 6)
+        Return Nothing
+    End Function
+
+    Public Shared Function ClearReader(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByVal failure As Exception, ByRef records As List(Of RecordBase), ByRef sourceReader As XmlReader, ByRef reader As XmlReader, ByRef nodeType As XmlNodeType, ByRef nodeName As String, ByRef hasNode As Boolean, ByRef result As RecordBase(), ByVal stream As Stream) As RecordBase()
+        reader = Nothing
+        ' This pushes 26 as the step to return to once step 23 finishes.
+        returnStack = New Integer() {26}
+        state = 23
+        Return Nothing
+    End Function
+
+    Public Shared Function AddRecordAndRead(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByVal failure As Exception, ByRef records As List(Of RecordBase), ByRef sourceReader As XmlReader, ByRef reader As XmlReader, ByRef nodeType As XmlNodeType, ByRef nodeName As String, ByRef hasNode As Boolean, ByRef result As RecordBase(), ByVal stream As Stream) As RecordBase()
+        ' ReadOuterXml captures the element together with all its children as one record.
+        records.Add(New XmlParseContext(reader.ReadOuterXml()))
+        hasNode = reader.Read()
+        state = If(hasNode, 16, 22)
+        Return Nothing
+    End Function
+
+    Public Shared Function StartQuery(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasFirst As Boolean, ByRef hasSecond As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal firstValue As Integer, ByVal secondValue As Integer, ByVal keyText As String, ByVal owner As RequestState, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
+        query = setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567263262)
+        ' A negative value means the parameter is omitted.
+        hasFirst = firstValue >= 0
+        state = If(hasFirst, 3, 4)
+        Return Nothing
+    End Function
+
+    Public Shared Function PopReturnState(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByVal failure As Exception, ByRef records As List(Of RecordBase), ByRef sourceReader As XmlReader, ByRef reader As XmlReader, ByRef nodeType As XmlNodeType, ByRef nodeName As String, ByRef hasNode As Boolean, ByRef result As RecordBase(), ByVal stream As Stream) As RecordBase()
+        ' This uses the same pop rule as DisposeReaderAndReturn, but without closing the reader.
+        If returnStack Is Nothing Then
+            state = 1
+            Return Nothing
+        End If
+        If returnStack.Length = 0 Then
+            state = 26
+            Return Nothing
+        End If
+        state = returnStack(0)
+        Dim remaining As Integer() = New Integer(returnStack.Length - 2) {}
+        Array.Copy(returnStack, 1, remaining, 0, remaining.Length)
+        returnStack = remaining
+        Return Nothing
+    End Function
+
+    Public Shared Function SkipNode(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByVal failure As Exception, ByRef records As List(Of RecordBase), ByRef sourceReader As XmlReader, ByRef reader As XmlReader, ByRef nodeType As XmlNodeType, ByRef nodeName As String, ByRef hasNode As Boolean, ByRef result As RecordBase(), ByVal stream As Stream) As RecordBase()
+        state = 21
+        Return Nothing
+    End Function
+
+    Public Shared Function AppendSecondValue(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasFirst As Boolean, ByRef hasSecond As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal firstValue As Integer, ByVal secondValue As Integer, ByVal keyText As String, ByVal owner As RequestState, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
+        query = String.Concat(query, String.Format(CultureInfo.InvariantCulture, setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567266431), secondValue))
+        hasKey = keyText IsNot Nothing
+        state = If(hasKey, 7, 8)
+        Return Nothing
+    End Function
+
+    Public Shared Function ReturnRecords(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByVal failure As Exception, ByRef records As List(Of RecordBase), ByRef sourceReader As XmlReader, ByRef reader As XmlReader, ByRef nodeType As XmlNodeType, ByRef nodeName As String, ByRef hasNode As Boolean, ByRef result As RecordBase(), ByVal stream As Stream) As RecordBase()
+        ' An empty list yields an empty array, never Nothing.
+        result = records.ToArray()
+        state = 0
+        Return result
+    End Function
+
+    Public Shared Function BeginRequest(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasFirst As Boolean, ByRef hasSecond As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal firstValue As Integer, ByVal secondValue As Integer, ByVal keyText As String, ByVal owner As RequestState, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
+        ' The request is marked busy before it exists, and only EndResponse clears the flag.
+        owner.IsBusy = True
+        owner.Request = WebRequest.Create(requestUri)
+        ' The callback receives asyncState. EndResponse is the step that calls EndGetResponse to
+        ' complete the operation.
+        asyncResult = DirectCast(owner.Request, WebRequest).BeginGetResponse(callback, asyncState)
+        state = 0
+        Return asyncResult
+    End Function
+
+    Public Shared Function SkipElement(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByVal failure As Exception, ByRef records As List(Of RecordBase), ByRef sourceReader As XmlReader, ByRef reader As XmlReader, ByRef nodeType As XmlNodeType, ByRef nodeName As String, ByRef hasNode As Boolean, ByRef result As RecordBase(), ByVal stream As Stream) As RecordBase()
+        state = 21
+        Return Nothing
+    End Function
+
+    Public Shared Function CreateReader(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByVal failure As Exception, ByRef records As List(Of RecordBase), ByRef sourceReader As XmlReader, ByRef reader As XmlReader, ByRef nodeType As XmlNodeType, ByRef nodeName As String, ByRef hasNode As Boolean, ByRef result As RecordBase(), ByVal stream As Stream) As RecordBase()
+        ' A fresh list is created for each response, so records from earlier responses never carry
+        ' over.
+        records = New List(Of RecordBase)()
+        sourceReader = XmlReader.Create(stream)
+        state = 15
+        Return Nothing
+    End Function
+End Class

@@ -1,0 +1,365 @@
+Option Strict On
+
+Partial Public NotInheritable Class StyledTextBox
+
+    Inherits TextBox
+
+    ''' <summary>
+    ''' Every State method below stores the next step in state before returning; the numbers are
+    ''' targets within one step sequence and must be kept in step with that sequence.
+    ''' </summary>
+    Public DrawPlaceholder As Boolean
+    Public SelectAllOnEnter As Boolean
+    Public PlaceholderOnFocus As Boolean
+    Public PlaceholderText As String
+    Public PlaceholderColor As Color
+    ''' <summary>
+    ''' Typed Object, but both the getter and the draw steps cast it with CType to Font, so any
+    ''' other non-Nothing value throws InvalidCastException there.
+    ''' </summary>
+    Public PlaceholderFont As Object
+    ''' <summary>
+    ''' Shared, so one array serves every instance.
+    ''' </summary>
+    Public Shared NativeHandles As IntPtr()
+
+    ''' <summary>
+    ''' A shared constructor runs once per type, before the first instance or shared member is used.
+    ''' </summary>
+    Shared Sub New()
+        BlackgetCoClass()
+    End Sub
+
+    ''' <summary>
+    ''' Shared methods cannot use MyBase, so the state steps call this wrapper to reach
+    ''' TextBox.WndProc without going through any override in this class.
+    ''' </summary>
+    Private Sub BaseWndProc(ByRef m As Message)
+        MyBase.WndProc(m)
+    End Sub
+
+    Private Sub BaseCreateHandle()
+        MyBase.CreateHandle()
+    End Sub
+
+    ''' <summary>
+    ''' The result is also written to flag.
+    ''' </summary>
+    Public Shared Function StateGetPlaceholderOnFocus(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flag As Boolean, control As StyledTextBox) As Boolean
+        flag = control.PlaceholderOnFocus
+        Dim result As Boolean = flag
+        state = 0
+        Return result
+    End Function
+
+    Public Shared Sub StateBaseEnter(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flag As Boolean, control As StyledTextBox, e As EventArgs)
+        control.OnEnter(e)
+        state = 0
+    End Sub
+
+    Public Shared Sub StateCheckMessageFalse(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef msg As Integer, ByRef flag As Boolean, ByRef m As Message, control As StyledTextBox)
+        flag = False
+        ' flag is always False here, so this step always goes to 33.
+        state = If(flag, 32, 33)
+    End Sub
+
+    Public Shared Sub StateSetDrawPlaceholder(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef msg As Integer, ByRef flag As Boolean, ByRef m As Message, control As StyledTextBox)
+        ' Do not explain ed; its result is only negated into DrawPlaceholder before going to 27.
+        control.DrawPlaceholder = Not control.ed()
+        state = 27
+    End Sub
+
+    Public Shared Sub StateBaseWndProc(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef msg As Integer, ByRef flag As Boolean, ByRef m As Message, control As StyledTextBox)
+        control.BaseWndProc(m)
+        ' 15 is WM_PAINT: after the base control has painted, go to 28 to draw the hint over it;
+        ' any other message goes to 31.
+        state = If(m.Msg = 15, 28, 31)
+    End Sub
+
+    Public Shared Sub StateForceDrawBaseWndProc(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef msg As Integer, ByRef flag As Boolean, ByRef m As Message, control As StyledTextBox)
+        ' Set before the base call so that DrawPlaceholder is already true during and after that
+        ' call.
+        control.DrawPlaceholder = True
+        control.BaseWndProc(m)
+        state = If(m.Msg = 15, 28, 31)
+    End Sub
+
+    Public Shared Sub StateSetPlaceholderFont(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), control As StyledTextBox, value As Font)
+        control.PlaceholderFont = value
+        control.Invalidate()
+        state = 0
+    End Sub
+
+    Public Shared Sub StateSetPlaceholderText(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), control As StyledTextBox, value As String)
+        ' Stored trimmed, so " Name " draws as "Name". Nothing throws NullReferenceException
+        ' before the field changes and before any repaint.
+        control.PlaceholderText = value.Trim()
+        control.Invalidate()
+        state = 0
+    End Sub
+
+    Public Shared Sub StateEnterFalse(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flag As Boolean, control As StyledTextBox, e As EventArgs)
+        flag = False
+        ' flag is always False here, so this step always goes to 15.
+        state = If(flag, 14, 15)
+    End Sub
+
+    Public Shared Sub StatePrepareDraw(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flags As TextFormatFlags, ByRef bounds As Rectangle, ByRef alignment As HorizontalAlignment, control As StyledTextBox, g As Graphics)
+        ' NoPadding keeps the hint flush with the edit text; EndEllipsis cuts long hints with
+        ' "..." to fit the client area.
+        flags = TextFormatFlags.NoPadding Or TextFormatFlags.EndEllipsis
+        bounds = control.ClientRectangle
+        alignment = control.TextAlign
+        Select Case alignment
+            Case HorizontalAlignment.Left
+                state = 46
+            Case HorizontalAlignment.Right
+                state = 47
+            Case HorizontalAlignment.Center
+                state = 48
+            ' Any other alignment value goes to 49 with no alignment flag and no offset.
+            Case Else
+                state = 49
+        End Select
+    End Sub
+
+    Public Shared Sub StateAlignLeft(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flags As TextFormatFlags, ByRef bounds As Rectangle, ByRef alignment As HorizontalAlignment, control As StyledTextBox, g As Graphics)
+        flags = flags Or TextFormatFlags.Left
+        ' Left alignment moves the hint one pixel right and one down; center and right move it
+        ' only down.
+        bounds.Offset(1, 1)
+        state = 45
+    End Sub
+
+    Public Shared Sub StateCallDraw(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef msg As Integer, ByRef flag As Boolean, ByRef m As Message, control As StyledTextBox)
+        control.eb()
+        state = 0
+    End Sub
+
+    Public Shared Sub StateDrawWithGraphics(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ex As Exception, ByRef g As Graphics, control As StyledTextBox)
+        control.eb(g)
+        ' Push 39 so that the pop after disposing the graphics resumes at 39.
+        Dim newStack As Integer() = New Integer(0) {}
+        newStack(0) = 39
+        returnStack = newStack
+        state = 36
+    End Sub
+
+    Public Shared Sub StateEnterCheckSelectAll(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flag As Boolean, control As StyledTextBox, e As EventArgs)
+        flag = control.SelectAllOnEnter
+        state = If(flag, 14, 15)
+    End Sub
+
+    Public Shared Sub StateAlignCenter(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flags As TextFormatFlags, ByRef bounds As Rectangle, ByRef alignment As HorizontalAlignment, control As StyledTextBox, g As Graphics)
+        flags = flags Or TextFormatFlags.HorizontalCenter
+        bounds.Offset(0, 1)
+        state = 45
+    End Sub
+
+    Public Shared Function StateGetPlaceholderColor(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef value As Color, control As StyledTextBox) As Color
+        value = control.PlaceholderColor
+        Dim result As Color = value
+        state = 0
+        Return result
+    End Function
+
+    Public Shared Function StateGetPlaceholderFont(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef value As Font, control As StyledTextBox) As Font
+        value = CType(control.PlaceholderFont, Font)
+        Dim result As Font = value
+        state = 0
+        Return result
+    End Function
+
+    Public Shared Sub StateCreateHandle(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flag As Boolean, control As StyledTextBox)
+        control.BaseCreateHandle()
+        state = 0
+    End Sub
+
+    Public Shared Sub StateSetPlaceholderColor(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), control As StyledTextBox, value As Color)
+        control.PlaceholderColor = value
+        control.Invalidate()
+        state = 0
+    End Sub
+
+    Public Shared Sub StateCheckHasText(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flag As Boolean, control As StyledTextBox, e As EventArgs)
+        state = If(control.Text.Length > 0, 12, 13)
+    End Sub
+
+    Public Shared Sub StateSetPlaceholderOnFocus(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), control As StyledTextBox, value As Boolean)
+        control.PlaceholderOnFocus = value
+        state = 0
+    End Sub
+
+    ''' <summary>
+    ''' Pop the first entry of returnStack into state. Nothing goes to 1 and an empty stack goes to
+    ''' 39. Example: {39, 5} gives state 39 and leaves {5}; a one-entry stack leaves an empty array,
+    ''' because the bound is -1.
+    ''' </summary>
+    Public Shared Sub StatePopReturnState(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ex As Exception, ByRef g As Graphics, control As StyledTextBox)
+        If returnStack Is Nothing Then
+            state = 1
+            Return
+        End If
+        If returnStack.Length = 0 Then
+            state = 39
+            Return
+        End If
+        state = returnStack(0)
+        Dim remaining As Integer() = New Integer(returnStack.Length - 2) {}
+        Array.Copy(returnStack, 1, remaining, 0, remaining.Length)
+        returnStack = remaining
+    End Sub
+
+    Public Shared Sub StateCreateGraphics(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ex As Exception, ByRef g As Graphics, control As StyledTextBox)
+        ' This Graphics belongs to this step sequence and is disposed in the dispose-and-pop step.
+        g = control.CreateGraphics()
+        state = 35
+    End Sub
+
+    Public Shared Sub StatePaintDone(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flag As Boolean, control As StyledTextBox, e As PaintEventArgs)
+        state = 0
+    End Sub
+
+    Public Shared Sub StateGoToSetDrawPlaceholder(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef msg As Integer, ByRef flag As Boolean, ByRef m As Message, control As StyledTextBox)
+        state = 27
+    End Sub
+
+    Public Shared Sub StateTextAlignChanged(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), control As StyledTextBox, e As EventArgs)
+        ' Base first so that TextAlignChanged handlers run; then repaint so the hint moves to the
+        ' new alignment.
+        control.OnTextAlignChanged(e)
+        control.Invalidate()
+        state = 0
+    End Sub
+
+    Public Shared Sub StatePaintDraw(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flag As Boolean, control As StyledTextBox, e As PaintEventArgs)
+        control.eb(e.Graphics)
+        state = 0
+    End Sub
+
+    Public Shared Sub StateCheckUserPaint(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef msg As Integer, ByRef flag As Boolean, ByRef m As Message, control As StyledTextBox)
+        ' A control that does not set UserPaint goes to 32, and one that paints for itself goes to
+        ' 33.
+        flag = Not control.GetStyle(ControlStyles.UserPaint)
+        state = If(flag, 32, 33)
+    End Sub
+
+    Public Shared Sub StateCheckDrawPlaceholder(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef msg As Integer, ByRef flag As Boolean, ByRef m As Message, control As StyledTextBox)
+        state = If(control.DrawPlaceholder, 29, 31)
+    End Sub
+
+    Public Shared Sub StateCheckNotDisposed(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flag As Boolean, control As StyledTextBox)
+        flag = Not control.IsDisposed
+        state = If(flag, 51, 52)
+    End Sub
+
+    Public Shared Sub StatePaintFalse(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flag As Boolean, control As StyledTextBox, e As PaintEventArgs)
+        ' flag is always False here, so this step always goes to 21.
+        flag = False
+        state = If(flag, 20, 21)
+    End Sub
+
+    Public Shared Sub StateAlignRightAndDraw(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flags As TextFormatFlags, ByRef bounds As Rectangle, ByRef alignment As HorizontalAlignment, control As StyledTextBox, g As Graphics)
+        flags = flags Or TextFormatFlags.Right
+        bounds.Offset(0, 1)
+        ' Unlike left and center, right alignment draws here and ends instead of going to 45. When
+        ' disabled, the background is SystemColors.Control instead of BackColor.
+        TextRenderer.DrawText(g, control.PlaceholderText, CType(control.PlaceholderFont, Font), bounds, control.PlaceholderColor, If(control.Enabled, control.BackColor, SystemColors.Control), flags)
+        state = 0
+    End Sub
+
+    Public Shared Sub StateSelectAllAndEnter(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flag As Boolean, control As StyledTextBox, e As EventArgs)
+        ' Select before OnEnter, so Enter handlers already see all text selected.
+        control.SelectAll()
+        control.OnEnter(e)
+        state = 0
+    End Sub
+
+    Public Shared Sub StateCheckTextEmpty(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef msg As Integer, ByRef flag As Boolean, ByRef m As Message, control As StyledTextBox)
+        ' Only an empty Text leads to 30, the branch that may draw the hint.
+        state = If(control.Text.Length = 0, 30, 31)
+    End Sub
+
+    Public Shared Function StateGetSelectAllOnEnter(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flag As Boolean, control As StyledTextBox) As Boolean
+        flag = control.SelectAllOnEnter
+        Dim result As Boolean = flag
+        state = 0
+        Return result
+    End Function
+
+    Public Shared Sub StateCreateHandleDone(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flag As Boolean, control As StyledTextBox)
+        state = 0
+    End Sub
+
+    Public Shared Function StateGetPlaceholderText(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef value As String, control As StyledTextBox) As String
+        value = control.PlaceholderText
+        Dim result As String = value
+        state = 0
+        Return result
+    End Function
+
+    Public Shared Sub StateDisposeGraphicsAndPop(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ex As Exception, ByRef g As Graphics, control As StyledTextBox)
+        ' Dispose before branching so the Graphics is released on every pop outcome, including a
+        ' Nothing or empty stack.
+        g.Dispose()
+        If returnStack Is Nothing Then
+            state = 1
+            Return
+        End If
+        If returnStack.Length = 0 Then
+            state = 39
+            Return
+        End If
+        state = returnStack(0)
+        Dim remaining As Integer() = New Integer(returnStack.Length - 2) {}
+        Array.Copy(returnStack, 1, remaining, 0, remaining.Length)
+        returnStack = remaining
+    End Sub
+
+    Public Shared Sub StateCheckKillFocus(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef msg As Integer, ByRef flag As Boolean, ByRef m As Message, control As StyledTextBox)
+        ' Uses msg cached by the set-focus check instead of m.Msg; 8 is WM_KILLFOCUS.
+        state = If(msg = 8, 26, 24)
+    End Sub
+
+    Public Shared Sub StateAlignDefault(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flags As TextFormatFlags, ByRef bounds As Rectangle, ByRef alignment As HorizontalAlignment, control As StyledTextBox, g As Graphics)
+        state = 45
+    End Sub
+
+    Public Shared Sub StateDrawDone(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ex As Exception, ByRef g As Graphics, control As StyledTextBox)
+        state = 0
+    End Sub
+
+    Public Shared Sub StatePaintCheckTextEmpty(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flag As Boolean, control As StyledTextBox, e As PaintEventArgs)
+        ' The hint is a candidate only while Text is empty; any character, even a space, hides it.
+        flag = control.Text.Length = 0
+        state = If(flag, 20, 21)
+    End Sub
+
+    Public Shared Sub StateSetSelectAllOnEnter(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), control As StyledTextBox, value As Boolean)
+        control.SelectAllOnEnter = value
+        state = 0
+    End Sub
+
+    Public Shared Sub StateWndProcDone(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef msg As Integer, ByRef flag As Boolean, ByRef m As Message, control As StyledTextBox)
+        state = 0
+    End Sub
+
+    Public Shared Sub StateDrawPlaceholderText(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flags As TextFormatFlags, ByRef bounds As Rectangle, ByRef alignment As HorizontalAlignment, control As StyledTextBox, g As Graphics)
+        TextRenderer.DrawText(g, control.PlaceholderText, CType(control.PlaceholderFont, Font), bounds, control.PlaceholderColor, If(control.Enabled, control.BackColor, SystemColors.Control), flags)
+        state = 0
+    End Sub
+
+    Public Shared Sub StateCheckSetFocus(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef msg As Integer, ByRef flag As Boolean, ByRef m As Message, control As StyledTextBox)
+        ' Cached so the later kill-focus check compares against the same message id; 7 is
+        ' WM_SETFOCUS.
+        msg = m.Msg
+        state = If(msg = 7, 25, 23)
+    End Sub
+
+    Public Shared Sub StateBasePaint(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flag As Boolean, control As StyledTextBox, e As PaintEventArgs)
+        ' The base paint runs first, so the hint drawn afterwards sits on top of it.
+        control.OnPaint(e)
+        state = If(control.DrawPlaceholder, 18, 19)
+    End Sub
+
+End Class
