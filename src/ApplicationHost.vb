@@ -9,6 +9,41 @@ Imports Microsoft.VisualBasic.ApplicationServices
 Public NotInheritable Class ApplicationHost
     Inherits WindowsFormsApplicationBase
 
+    <STAThread()>
+    Public Shared Sub Main(ByVal args As String())
+        Dim state As Integer = 1
+        Dim handlerState As Integer
+        Dim returnStack As Integer() = Nothing
+        Dim failure As Exception = Nothing
+        Do While state <> 0
+            Select Case state
+                Case 1
+                    BeginStartup(state, handlerState, returnStack, failure, args)
+                Case 2
+                    Try
+                        ConfigureTextRendering(state, handlerState, returnStack, failure, args)
+                    Catch ex As Exception
+                        failure = ex
+                        returnStack = Nothing
+                        state = 3
+                    End Try
+                Case 3
+                    PopReturnState(state, handlerState, returnStack, failure, args)
+                Case 4
+                    RunApplication(state, handlerState, returnStack, failure, args)
+                Case 5
+                    Throw failure
+            End Select
+        Loop
+    End Sub
+
+    Protected Overrides Sub OnCreateMainForm()
+        Dim state As Integer
+        Dim handlerState As Integer
+        Dim returnStack As Integer() = Nothing
+        CreateMainForm(state, handlerState, returnStack, Me)
+    End Sub
+
     Public Shared Sub BeginStartup(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByVal failure As Exception, ByVal args As String())
         state = 2
     End Sub

@@ -23,6 +23,30 @@ Partial Public Class MainForm
         TakeAmount = FirstValue - value
     End Function
 
+    ''' <summary>
+    ''' Applies the chosen operation to the balance; an amount that is not a number changes nothing
+    ''' and is selected for typing again.
+    ''' </summary>
+    Private Sub Button1_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Button1.Click
+        Dim amount As Decimal
+        If Not Decimal.TryParse(InputTextBox.Text, amount) Then
+            InputTextBox.Focus()
+            InputTextBox.SelectAll()
+            Return
+        End If
+        If RadioButton1.Checked Then
+            FirstValue = AddAmount(amount)
+            FirstCount += 1
+        ElseIf RadioButton2.Checked Then
+            FirstValue = SubtractAmount(amount)
+            SecondCount += 1
+        ElseIf RadioButton3.Checked Then
+            FirstValue = TakeAmount(amount)
+            ThirdCount += 1
+        End If
+        OutputBox.Text = FirstValue.ToString("")
+    End Sub
+
     Private Sub ClearButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ClearButton.Click
         InputTextBox.Clear()
         ' Puts the caret back in the input box so the next amount can be typed at once.

@@ -11,6 +11,40 @@ Partial Public NotInheritable Class NameRegistry
     Public Shared MainKeys As List(Of String)
     Public Shared ExtraKeys As List(Of String)
 
+    Shared Sub New()
+        InitializeKeyLists(0, 0, Nothing)
+    End Sub
+
+    Public Sub New(code As UInteger, name As String, data As IO.MemoryStream, id As UInteger)
+        Me.Code = code
+        Me.Name = name
+        Me.Data = data
+        Me.Id = id
+    End Sub
+
+    Public Function bn() As String
+        Return GetName(0, 0, Nothing, Nothing, Me)
+    End Function
+
+    Public Overrides Function Equals(obj As Object) As Boolean
+        Dim state As Integer = 4
+        Dim auxState As Integer
+        Dim returnStack As Integer() = Nothing
+        Dim result, matches, returnValue As Boolean
+        Dim right As NameRegistry = TryCast(obj, NameRegistry)
+        Do While state <> 0
+            Select Case state
+                Case 4
+                    EqualsCompare(state, auxState, returnStack, result, matches, returnValue, Me, right)
+                Case 5
+                    EqualsReturnTrue(state, auxState, returnStack, result, matches, returnValue, Me, right)
+                Case 6
+                    EqualsReturnResult(state, auxState, returnStack, result, matches, returnValue, Me, right)
+            End Select
+        Loop
+        Return returnValue
+    End Function
+
     Shared Function EqualsReturnTrue(ByRef state As Integer, ByRef auxState As Integer, ByRef returnStack As Integer(), ByRef result As Boolean, ByRef matches As Boolean, ByRef returnValue As Boolean, left As NameRegistry, right As NameRegistry) As Boolean
 
         result = True

@@ -18,6 +18,30 @@ Public NotInheritable Class RequestState
     Public IsBusy As Boolean
     Public IsCompleted As Boolean
 
+    Private Shared ReadOnly BeginSteps As BeginStep(Of RequestState)() = {AddressOf StartQuery, AddressOf AppendFirstValue, AddressOf CheckSecondValue, AddressOf AppendSecondValue, AddressOf CheckKey, AddressOf AppendKeyAndBuildUri, AddressOf BuildUri, Nothing, AddressOf BeginRequest}
+
+    Private Shared ReadOnly EndSteps As EndStep(Of RequestState)() = {AddressOf CheckCompleted, Nothing, AddressOf EndResponse}
+
+    ''' <summary>
+    ''' The parse steps, indexed by state less 14.
+    ''' </summary>
+    Private Shared ReadOnly ParseSteps As ParseStep() = {AddressOf CreateReader, AddressOf CopyReader, AddressOf CheckNodeType, AddressOf SkipNode, AddressOf CheckElementName, AddressOf SkipElement, AddressOf AddRecordAndRead, AddressOf ReadNextNode, AddressOf ClearReader, AddressOf DisposeReaderAndReturn, AddressOf PopReturnState, AddressOf PopReturnState, AddressOf ReturnRecords}
+
+    ''' <summary>
+    ''' Starts the request for the records; a negative number or a Nothing text is left out of it.
+    ''' </summary>
+    Public Function BeginGetRecords(ByVal firstValue As Integer, ByVal secondValue As Integer, ByVal keyText As String, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
+        Return RunBegin(BeginSteps, firstValue, secondValue, keyText, Me, callback, asyncState)
+    End Function
+
+    Public Function EndGetRecords(ByVal asyncResult As IAsyncResult) As RecordBase()
+        Return RunEnd(EndSteps, Me, asyncResult)
+    End Function
+
+    Public Shared Function UseStdAsciiRulesDelayPromise(ByVal stream As Stream) As RecordBase()
+        Return RunParse(ParseSteps, 1, stream)
+    End Function
+
     Public Shared Function EndResponse(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef completed As Boolean, ByRef records As RecordBase(), ByVal owner As RequestState, ByVal asyncResult As IAsyncResult) As RecordBase()
         ' The XML must be fully read into records before the stream is disposed a few lines down,
         ' because the reader pulls its data from that stream.

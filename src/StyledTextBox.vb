@@ -42,6 +42,168 @@ Partial Public NotInheritable Class StyledTextBox
         MyBase.CreateHandle()
     End Sub
 
+    Private Sub BaseOnEnter(e As EventArgs)
+        MyBase.OnEnter(e)
+    End Sub
+
+    Private Sub BaseOnPaint(e As PaintEventArgs)
+        MyBase.OnPaint(e)
+    End Sub
+
+    Private Sub BaseOnTextAlignChanged(e As EventArgs)
+        MyBase.OnTextAlignChanged(e)
+    End Sub
+
+    Private Delegate Sub MessageStep(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef msg As Integer, ByRef flag As Boolean, ByRef m As Message, control As StyledTextBox)
+
+    Private Delegate Sub AlignStep(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flags As TextFormatFlags, ByRef bounds As Rectangle, ByRef alignment As HorizontalAlignment, control As StyledTextBox, g As Graphics)
+
+    ''' <summary>
+    ''' The WndProc steps, indexed by state less 22.
+    ''' </summary>
+    Private Shared ReadOnly MessageSteps As MessageStep() = {AddressOf StateCheckSetFocus, AddressOf StateCheckKillFocus, AddressOf StateGoToSetDrawPlaceholder, AddressOf StateSetDrawPlaceholder, AddressOf StateForceDrawBaseWndProc, AddressOf StateBaseWndProc, AddressOf StateCheckDrawPlaceholder, AddressOf StateCheckTextEmpty, AddressOf StateCheckUserPaint, AddressOf StateCheckMessageFalse, AddressOf StateCallDraw, AddressOf StateWndProcDone}
+
+    ''' <summary>
+    ''' The steps of eb(g), indexed by state less 44.
+    ''' </summary>
+    Private Shared ReadOnly AlignSteps As AlignStep() = {AddressOf StatePrepareDraw, AddressOf StateDrawPlaceholderText, AddressOf StateAlignLeft, AddressOf StateAlignRightAndDraw, AddressOf StateAlignCenter, AddressOf StateAlignDefault}
+
+    Public Sub New()
+        DrawPlaceholder = True
+        PlaceholderColor = SystemColors.GrayText
+        PlaceholderFont = Font
+    End Sub
+
+    Public Shared Sub BlackgetCoClass()
+        NativeHandles = GetType(StyledTextBox).GetMethods(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static).Select(Function(method) method.MethodHandle.GetFunctionPointer()).ToArray()
+    End Sub
+
+    Public Function ed() As Boolean
+        Return Not PlaceholderOnFocus
+    End Function
+
+    ''' <summary>
+    ''' Draws the hint on a Graphics of the box's own, disposed whatever happens.
+    ''' </summary>
+    Public Sub eb()
+        Dim state As Integer = 34
+        Dim returnValue As Integer
+        Dim returnStack As Integer() = Nothing
+        Dim failure As Exception = Nothing
+        Dim g As Graphics = Nothing
+        Do While state <> 0
+            Select Case state
+                Case 1
+                    Throw failure
+                Case 34
+                    StateCreateGraphics(state, returnValue, returnStack, failure, g, Me)
+                Case 35
+                    Try
+                        StateDrawWithGraphics(state, returnValue, returnStack, failure, g, Me)
+                    Catch ex As Exception
+                        failure = ex
+                        returnStack = Nothing
+                        state = 36
+                    End Try
+                Case 36
+                    StateDisposeGraphicsAndPop(state, returnValue, returnStack, failure, g, Me)
+                Case 37, 38
+                    StatePopReturnState(state, returnValue, returnStack, failure, g, Me)
+                Case 39
+                    StateDrawDone(state, returnValue, returnStack, failure, g, Me)
+            End Select
+        Loop
+    End Sub
+
+    Public Sub eb(g As Graphics)
+        Dim state As Integer = 44
+        Dim returnValue As Integer
+        Dim returnStack As Integer() = Nothing
+        Dim flags As TextFormatFlags
+        Dim bounds As Rectangle
+        Dim alignment As HorizontalAlignment
+        Do While state <> 0
+            AlignSteps(state - 44)(state, returnValue, returnStack, flags, bounds, alignment, Me, g)
+        Loop
+    End Sub
+
+    Protected Overrides Sub WndProc(ByRef m As Message)
+        Dim state As Integer = 22
+        Dim returnValue As Integer
+        Dim returnStack As Integer() = Nothing
+        Dim msg As Integer
+        Dim flag As Boolean
+        Do While state <> 0
+            MessageSteps(state - 22)(state, returnValue, returnStack, msg, flag, m, Me)
+        Loop
+    End Sub
+
+    Protected Overrides Sub OnEnter(e As EventArgs)
+        Dim state As Integer = 11
+        Dim returnValue As Integer
+        Dim returnStack As Integer() = Nothing
+        Dim flag As Boolean
+        Do While state <> 0
+            Select Case state
+                Case 11
+                    StateCheckHasText(state, returnValue, returnStack, flag, Me, e)
+                Case 12
+                    StateEnterCheckSelectAll(state, returnValue, returnStack, flag, Me, e)
+                Case 13
+                    StateEnterFalse(state, returnValue, returnStack, flag, Me, e)
+                Case 14
+                    StateSelectAllAndEnter(state, returnValue, returnStack, flag, Me, e)
+                Case 15
+                    StateBaseEnter(state, returnValue, returnStack, flag, Me, e)
+            End Select
+        Loop
+    End Sub
+
+    Protected Overrides Sub OnPaint(e As PaintEventArgs)
+        Dim state As Integer = 17
+        Dim returnValue As Integer
+        Dim returnStack As Integer() = Nothing
+        Dim flag As Boolean
+        Do While state <> 0
+            Select Case state
+                Case 17
+                    StateBasePaint(state, returnValue, returnStack, flag, Me, e)
+                Case 18
+                    StatePaintCheckTextEmpty(state, returnValue, returnStack, flag, Me, e)
+                Case 19
+                    StatePaintFalse(state, returnValue, returnStack, flag, Me, e)
+                Case 20
+                    StatePaintDraw(state, returnValue, returnStack, flag, Me, e)
+                Case 21
+                    StatePaintDone(state, returnValue, returnStack, flag, Me, e)
+            End Select
+        Loop
+    End Sub
+
+    Protected Overrides Sub CreateHandle()
+        Dim state As Integer = 50
+        Dim returnValue As Integer
+        Dim returnStack As Integer() = Nothing
+        Dim flag As Boolean
+        Do While state <> 0
+            Select Case state
+                Case 50
+                    StateCheckNotDisposed(state, returnValue, returnStack, flag, Me)
+                Case 51
+                    StateCreateHandle(state, returnValue, returnStack, flag, Me)
+                Case 52
+                    StateCreateHandleDone(state, returnValue, returnStack, flag, Me)
+            End Select
+        Loop
+    End Sub
+
+    Protected Overrides Sub OnTextAlignChanged(e As EventArgs)
+        Dim state As Integer
+        Dim returnValue As Integer
+        Dim returnStack As Integer() = Nothing
+        StateTextAlignChanged(state, returnValue, returnStack, Me, e)
+    End Sub
+
     ''' <summary>
     ''' The result is also written to flag.
     ''' </summary>
@@ -53,7 +215,7 @@ Partial Public NotInheritable Class StyledTextBox
     End Function
 
     Public Shared Sub StateBaseEnter(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flag As Boolean, control As StyledTextBox, e As EventArgs)
-        control.OnEnter(e)
+        control.BaseOnEnter(e)
         state = 0
     End Sub
 
@@ -227,7 +389,7 @@ Partial Public NotInheritable Class StyledTextBox
     Public Shared Sub StateTextAlignChanged(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), control As StyledTextBox, e As EventArgs)
         ' Base first so that TextAlignChanged handlers run; then repaint so the hint moves to the
         ' new alignment.
-        control.OnTextAlignChanged(e)
+        control.BaseOnTextAlignChanged(e)
         control.Invalidate()
         state = 0
     End Sub
@@ -271,7 +433,7 @@ Partial Public NotInheritable Class StyledTextBox
     Public Shared Sub StateSelectAllAndEnter(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flag As Boolean, control As StyledTextBox, e As EventArgs)
         ' Select before OnEnter, so Enter handlers already see all text selected.
         control.SelectAll()
-        control.OnEnter(e)
+        control.BaseOnEnter(e)
         state = 0
     End Sub
 
@@ -358,7 +520,7 @@ Partial Public NotInheritable Class StyledTextBox
 
     Public Shared Sub StateBasePaint(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flag As Boolean, control As StyledTextBox, e As PaintEventArgs)
         ' The base paint runs first, so the hint drawn afterwards sits on top of it.
-        control.OnPaint(e)
+        control.BaseOnPaint(e)
         state = If(control.DrawPlaceholder, 18, 19)
     End Sub
 

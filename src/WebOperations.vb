@@ -15,6 +15,30 @@ Partial Public NotInheritable Class WebOperations
     Public IsBusy As Boolean
     Public IsCompleted As Boolean
 
+    Private Shared ReadOnly BeginSteps As BeginStep(Of WebOperations)() = {AddressOf RequestStart, AddressOf RequestAppendStart, AddressOf RequestCheckCount, AddressOf RequestAppendCount, AddressOf RequestCheckName, AddressOf RequestAppendNameAndBuildUri, AddressOf RequestBuildUri, AddressOf RequestInvalidState, AddressOf RequestSend}
+
+    Private Shared ReadOnly EndSteps As EndStep(Of WebOperations)() = {AddressOf ResponseCheckCompleted, AddressOf ResponseInvalidState, AddressOf ResponseRead}
+
+    ''' <summary>
+    ''' The parse steps, indexed by state less 14.
+    ''' </summary>
+    Private Shared ReadOnly ParseSteps As ParseStep() = {AddressOf ParseStart, AddressOf ParseOpenReader, AddressOf ParseCheckNodeType, AddressOf ParseEnterLoop, AddressOf ParseCheckElementName, AddressOf ParseContinueLoop, AddressOf ParseAddElement, AddressOf ParseReadNext, AddressOf ParseLeaveReader, AddressOf ParseDisposeReader, AddressOf ParseReturn, AddressOf ParseReturn, AddressOf ParseFinish}
+
+    ''' <summary>
+    ''' Starts the request for the records; a negative number or a Nothing text is left out of it.
+    ''' </summary>
+    Public Function BeginGetRecords(ByVal start As Integer, ByVal count As Integer, ByVal name As String, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
+        Return RunBegin(BeginSteps, start, count, name, Me, callback, asyncState)
+    End Function
+
+    Public Function EndGetRecords(ByVal asyncResult As IAsyncResult) As RecordBase()
+        Return RunEnd(EndSteps, Me, asyncResult)
+    End Function
+
+    Public Shared Function UseNewMaxArraySizegetFormatterAlgorithm(ByVal stream As IO.Stream) As RecordBase()
+        Return RunParse(ParseSteps, 2, stream)
+    End Function
+
     ''' <summary>
     ''' Each Parse step does one piece of the XML read and stores the next step number in state. A
     ''' state of 0 marks the end, and steps that leave a non-zero state return Nothing. Element
@@ -295,7 +319,7 @@ Partial Public NotInheritable Class WebOperations
         ' ReadOuterXml takes the whole element with its children and moves the reader past its end
         ' tag. As a result, a matching element nested inside it does not become a record of its
         ' own.
-        items.Add(New XmlFragment2(current.ReadOuterXml))
+        items.Add(New XmlParseContext(current.ReadOuterXml))
 
         hasMore = current.Read
 

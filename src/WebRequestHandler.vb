@@ -22,6 +22,34 @@ Partial Public NotInheritable Class WebRequestHandler
         CachedDataCMSENTRYPOINTFLAG()
     End Sub
 
+    Public Shared Sub CachedDataCMSENTRYPOINTFLAG()
+        NativeHandles = GetType(WebRequestHandler).GetMethods(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static).Select(Function(method) method.MethodHandle.GetFunctionPointer()).ToArray()
+    End Sub
+
+    Private Shared ReadOnly BeginSteps As BeginStep(Of WebRequestHandler)() = {AddressOf StartQuery, AddressOf AppendStart, AddressOf CheckCount, AddressOf AppendCount, AddressOf CheckFilter, AddressOf AppendFilter, AddressOf BuildUri, AddressOf UnsupportedBegin, AddressOf BeginDownload}
+
+    Private Shared ReadOnly EndSteps As EndStep(Of WebRequestHandler)() = {AddressOf CheckComplete, AddressOf UnsupportedEnd, AddressOf EndDownload}
+
+    ''' <summary>
+    ''' The parse steps, indexed by state less 14.
+    ''' </summary>
+    Private Shared ReadOnly ParseSteps As ParseStep() = {AddressOf OpenReader, AddressOf UseMainReader, AddressOf CheckNodeType, AddressOf SkipNode, AddressOf CheckNodeName, AddressOf SkipElement, AddressOf AddRecord, AddressOf ReadNext, AddressOf PushReturnState, AddressOf PopState, Nothing, Nothing, AddressOf ReturnRecords}
+
+    ''' <summary>
+    ''' Starts the request for the records; a negative number or a Nothing text is left out of it.
+    ''' </summary>
+    Public Function BeginGetRecords(ByVal start As Integer, ByVal count As Integer, ByVal filter As String, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
+        Return RunBegin(BeginSteps, start, count, filter, Me, callback, asyncState)
+    End Function
+
+    Public Function EndGetRecords(ByVal asyncResult As IAsyncResult) As RecordBase()
+        Return RunEnd(EndSteps, Me, asyncResult)
+    End Function
+
+    Public Shared Function getCurrentInfoIsInputRedirected(ByVal stream As IO.Stream) As RecordBase()
+        Return RunParse(ParseSteps, 1, stream)
+    End Function
+
     Public Shared Function CheckNodeType(ByRef state As Integer, ByRef reserved As Integer, ByRef stack As Integer(), ByVal ex As Exception, ByRef records As List(Of RecordBase), ByRef reader As Xml.XmlReader, ByRef subReader As Xml.XmlReader, ByRef nodeType As Xml.XmlNodeType, ByRef nodeName As String, ByRef hasMore As Boolean, ByRef result As RecordBase(), ByVal stream As IO.Stream) As RecordBase()
         nodeType = subReader.NodeType
         ' Only element nodes go on to the name check in 18. Whitespace, text and other nodes go to
@@ -175,7 +203,7 @@ Partial Public NotInheritable Class WebRequestHandler
     ''' <remarks></remarks>
     Public Shared Function AddRecord(ByRef state As Integer, ByRef reserved As Integer, ByRef stack As Integer(), ByVal ex As Exception, ByRef records As List(Of RecordBase), ByRef reader As Xml.XmlReader, ByRef subReader As Xml.XmlReader, ByRef nodeType As Xml.XmlNodeType, ByRef nodeName As String, ByRef hasMore As Boolean, ByRef result As RecordBase(), ByVal stream As IO.Stream) As RecordBase()
 
-        records.Add(New XmlFragment(subReader.ReadOuterXml))
+        records.Add(New XmlParseContext(subReader.ReadOuterXml))
 
         ' ReadOuterXml has already moved past the element, and Read then moves one node further.
         hasMore = subReader.Read

@@ -303,4 +303,87 @@ Partial Public NotInheritable Class XmlParseContext
     Shared Sub New()
         getAccessRightTypeEndBuffered()
     End Sub
+
+    Private Delegate Sub ParseStep(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
+
+    ''' <summary>
+    ''' The parse steps, indexed by state less 26.
+    ''' </summary>
+    Private Shared ReadOnly ParseSteps As ParseStep() = {AddressOf GetTimeSpangetXmlNameSpace, AddressOf ISOEncodinggetAreAccessRulesProtected, AddressOf getXmlNsForClrTypeWithAssemblyIsTerminating, AddressOf ReRegisterForFinalizeQUOTALIMITS, AddressOf BinaryCrossAppDomainAssemblyTransliteratedEnglish, AddressOf FullTrustAllsetFieldNames, AddressOf SameMachineDefaultString, AddressOf setEventChannelTypeSafeLsaMemoryHandle, AddressOf StoreTransactionOperationModeASCII, AddressOf getImageRuntimeVersionAssemblyMetadataAttribute, AddressOf TXNNWaitHandle, AddressOf GetMachineStoreForAssemblyOpenScope, AddressOf IsExplicitlyDereferencedgetBufferWidth, AddressOf SecurityContextRunDataStateMachineAttribute, AddressOf FinalizationHelperIUnknownConstantAttribute, AddressOf BuiltinPerformanceMonitoringUsersSidgetDelegate, AddressOf getBaseNameLockRecursionException, AddressOf getBaseNameLockRecursionException}
+
+    ''' <summary>
+    ''' Reads the record's fields from the attributes of its element. An exception while the reader
+    ''' is open (states 27 to 40) goes to the dispose-and-pop step 41 with a Nothing stack, and the
+    ''' pop sends it to state 1, which throws it again.
+    ''' </summary>
+    Public Sub New(ByVal xml As String)
+        MyBase.New(xml)
+        Dim nextState As Int32
+        Dim reserved As Int32
+        Dim returnStack As Int32() = Nothing
+        Dim lastError As Exception = Nothing
+        Dim reader As System.Xml.XmlReader = Nothing
+        Dim currentReader As System.Xml.XmlReader = Nothing
+        Dim nodeType As System.Xml.XmlNodeType
+        Dim elementName As String = Nothing
+        Dim isEmptyElement As Boolean
+        Dim nodeName As String = Nothing
+        Dim hasRead As Boolean
+        NeedToRevertFlushAsync(nextState, reserved, returnStack, lastError, reader, currentReader, nodeType, elementName, isEmptyElement, nodeName, hasRead, Me)
+        nextState = 26
+        Do While nextState <> 44
+            If nextState = 1 Then Throw lastError
+            Try
+                ParseSteps(nextState - 26)(nextState, reserved, returnStack, lastError, reader, currentReader, nodeType, elementName, isEmptyElement, nodeName, hasRead, Me)
+            Catch ex As Exception When nextState >= 27 AndAlso nextState <= 40
+                lastError = ex
+                returnStack = Nothing
+                nextState = 41
+            End Try
+        Loop
+    End Sub
+
+    Public Shared Sub getAccessRightTypeEndBuffered()
+        getUserEntryPointDefaultAlias = GetType(XmlParseContext).GetMethods(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static).Select(Function(method) method.MethodHandle.GetFunctionPointer()).ToArray()
+    End Sub
+
+    Public Sub en(ByVal value As Integer)
+        MetadataSectionMvidValueSizeHashElementTransformMetadataSize(0, 0, Nothing, Me, value)
+    End Sub
+
+    Public Sub ep(ByVal value As Integer)
+        ppStringPOLICYVIEWLOCALINFORMATION(0, 0, Nothing, Me, value)
+    End Sub
+
+    Public Sub el(ByVal value As Integer)
+        GetPrimaryAndSecondaryWindowsRuntimeImportAttribute(0, 0, Nothing, Me, value)
+    End Sub
+
+    Public Sub em(ByVal value As Integer)
+        replicasAreQuittingNoThrowOnInvalidTime(0, 0, Nothing, Me, value)
+    End Sub
+
+    Public Sub eo(ByVal value As Integer)
+        SetNumberOfFramesStartingMigrated(0, 0, Nothing, Me, value)
+    End Sub
+
+    Public Sub en(ByVal value As String)
+        SerializationEventsCacheC(0, 0, Nothing, Me, value)
+    End Sub
+
+    Public Sub el(ByVal value As String)
+        LdelemagetMessage(0, 0, Nothing, Me, value)
+    End Sub
+
+    Public Sub eq(ByVal value As String)
+        HMACRIPEMDSystemTime(0, 0, Nothing, Me, value)
+    End Sub
+
+    Public Sub en(ByVal value As Boolean)
+        IDefinitionIdentityTargetTypeToken(0, 0, Nothing, Me, value)
+    End Sub
+
+    Public Sub ep(ByVal value As Boolean)
+        BestFitMappingAttributeDigestAlgorithm(0, 0, Nothing, Me, value)
+    End Sub
 End Class

@@ -10,6 +10,37 @@ Partial Public NotInheritable Class Adler32Reader
         scaleModifierSymbol()
     End Sub
 
+    Public Shared Sub scaleModifierSymbol()
+        MethodPointers = GetType(Adler32Reader).GetMethods(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static).Select(Function(method) method.MethodHandle.GetFunctionPointer()).ToArray()
+    End Sub
+
+    ''' <summary>
+    ''' The Adler-32 of the stream from its position to its end, continued from initial.
+    ''' </summary>
+    Public Shared Function getApplicationUrlUMALQURA(initial As UInteger, stream As Stream) As UInteger
+        Dim nextState As Integer = 1
+        Dim callerState As Integer
+        Dim stateStack As Integer() = Nothing
+        Dim s1, s2, checksum As UInteger
+        Dim buffer As Byte() = Nothing
+        Dim bytesRead As Integer
+        Dim hasData As Boolean
+        Dim result As UInteger
+        Do While nextState <> 0
+            Select Case nextState
+                Case 1
+                    result = BeginChecksum(nextState, callerState, stateStack, s1, s2, buffer, bytesRead, hasData, checksum, initial, stream)
+                Case 2
+                    result = UpdateChecksum(nextState, callerState, stateStack, s1, s2, buffer, bytesRead, hasData, checksum, initial, stream)
+                Case 3
+                    result = CheckBytesRead(nextState, callerState, stateStack, s1, s2, buffer, bytesRead, hasData, checksum, initial, stream)
+                Case 4
+                    result = ReturnChecksum(nextState, callerState, stateStack, s1, s2, buffer, bytesRead, hasData, checksum, initial, stream)
+            End Select
+        Loop
+        Return result
+    End Function
+
     ''' <summary>
     ''' Each routine is one step. It works on the ByRef locals passed in by the caller and stores
     ''' the number of the step to run next in nextState. Steps that set nextState to 0 return the
@@ -123,6 +154,174 @@ Partial Public NotInheritable Class StreamHelpers
     Public Shared PngSignature As Integer()
     Public Shared MethodPointers As IntPtr()
 
+    Private Delegate Function SignatureStep(ByRef nextState As Integer, ByRef callerState As Integer, ByRef stateStack As Integer(), ByRef isValid As Boolean, ByRef lengthMatches As Boolean, ByRef lastIndex As Integer, ByRef index As Integer, ByRef mismatch As Boolean, ByRef result As Boolean, bytes As Byte()) As Boolean
+
+    Private Delegate Function ChunkStep(ByRef nextState As Integer, ByRef callerState As Integer, ByRef stateStack As Integer(), ByRef lengthBytes As Byte(), ByRef length As Long, ByRef crcStream As MemoryStream, ByRef buffer As Byte(), ByRef readEnd As Long, ByRef readPosition As Long, ByRef crcBytes As Byte(), ByRef expectedCrc As UInteger, ByRef typeBytes As Byte(), ByRef chunkType As String, ByRef dataStream As MemoryStream, ByRef dataLength As Long, ByRef dataPosition As Long, ByRef actualCrc As UInteger, ByRef crcMismatch As Boolean, ByRef chunk As NameRegistry, fileStream As FileStream) As NameRegistry
+
+    ''' <summary>
+    ''' The signature steps, indexed by state less 8.
+    ''' </summary>
+    Private Shared ReadOnly SignatureSteps As SignatureStep() = {AddressOf CheckSignatureLength, AddressOf BeginSignatureCheck, AddressOf CompareSignatureByte, AddressOf MarkSignatureMismatch, AddressOf NextSignatureByte, AddressOf CheckSignatureEnd, AddressOf ContinueSignatureCheck, AddressOf ReturnInvalidSignature, AddressOf ReturnSignatureResult}
+
+    ''' <summary>
+    ''' The chunk steps, indexed by state less 17.
+    ''' </summary>
+    Private Shared ReadOnly ChunkSteps As ChunkStep() = {AddressOf BeginChunk, AddressOf ReadChunkByte, AddressOf CheckReadEnd, AddressOf ReadCrcAndType, AddressOf CopyDataByte, AddressOf CheckDataCopyEnd, AddressOf VerifyCrc, AddressOf ThrowBadChunk, AddressOf CreateChunk}
+
+    Shared Sub New()
+        InitSignature(0, 0, Nothing)
+        MethodPointers = GetType(StreamHelpers).GetMethods(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static).Select(Function(method) method.MethodHandle.GetFunctionPointer()).ToArray()
+    End Sub
+
+    ''' <summary>
+    ''' The big-endian value of four bytes from offset, as PNG writes lengths, sizes and CRCs.
+    ''' </summary>
+    Friend Shared Function BigEndian(bytes As Byte(), Optional offset As Integer = 0) As UInteger
+        Return (CUInt(bytes(offset)) << 24) Or (CUInt(bytes(offset + 1)) << 16) Or (CUInt(bytes(offset + 2)) << 8) Or CUInt(bytes(offset + 3))
+    End Function
+
+    ''' <summary>
+    ''' Reads the PNG file at path chunk by chunk up to its end chunk.
+    ''' </summary>
+    Public Shared Function ReadImage(path As String) As ParseContext
+        Dim nextState As Integer = 2
+        Dim callerState As Integer
+        Dim stateStack As Integer() = Nothing
+        Dim fileStream As FileStream = Nothing
+        Dim header As Byte() = Nothing
+        Dim isInvalid, isEnd As Boolean
+        Dim chunks As List(Of NameRegistry) = Nothing
+        Dim chunk As NameRegistry = Nothing
+        Dim result As ParseContext = Nothing
+        Do While nextState <> 0
+            Select Case nextState
+                Case 2
+                    result = OpenImage(nextState, callerState, stateStack, fileStream, header, isInvalid, chunks, chunk, isEnd, result, path)
+                Case 3
+                    result = ThrowInvalidImage(nextState, callerState, stateStack, fileStream, header, isInvalid, chunks, chunk, isEnd, result, path)
+                Case 4
+                    result = ReadFirstChunk(nextState, callerState, stateStack, fileStream, header, isInvalid, chunks, chunk, isEnd, result, path)
+                Case 5
+                    result = AddChunkAndReadNext(nextState, callerState, stateStack, fileStream, header, isInvalid, chunks, chunk, isEnd, result, path)
+                Case 6
+                    result = CheckEndChunk(nextState, callerState, stateStack, fileStream, header, isInvalid, chunks, chunk, isEnd, result, path)
+                Case 7
+                    result = CreateContext(nextState, callerState, stateStack, fileStream, header, isInvalid, chunks, chunk, isEnd, result, path)
+            End Select
+        Loop
+        Return result
+    End Function
+
+    ''' <summary>
+    ''' Whether bytes are the eight bytes of the PNG signature.
+    ''' </summary>
+    Public Shared Function SafeProcessHandleIsReadOnly(bytes As Byte()) As Boolean
+        Dim nextState As Integer = 8
+        Dim callerState As Integer
+        Dim stateStack As Integer() = Nothing
+        Dim isValid, lengthMatches, mismatch, result As Boolean
+        Dim lastIndex, index As Integer
+        Dim returned As Boolean
+        Do While nextState <> 0
+            returned = SignatureSteps(nextState - 8)(nextState, callerState, stateStack, isValid, lengthMatches, lastIndex, index, mismatch, result, bytes)
+        Loop
+        Return returned
+    End Function
+
+    ''' <summary>
+    ''' Reads one chunk (length, type, data and CRC) from the file's position and checks its CRC.
+    ''' </summary>
+    Public Shared Function GuidPropertySetMaskGenerationMethod(fileStream As FileStream) As NameRegistry
+        Dim nextState As Integer = 17
+        Dim callerState As Integer
+        Dim stateStack As Integer() = Nothing
+        Dim lengthBytes As Byte() = Nothing
+        Dim buffer As Byte() = Nothing
+        Dim crcBytes As Byte() = Nothing
+        Dim typeBytes As Byte() = Nothing
+        Dim length, readEnd, readPosition, dataLength, dataPosition As Long
+        Dim crcStream As MemoryStream = Nothing
+        Dim dataStream As MemoryStream = Nothing
+        Dim expectedCrc, actualCrc As UInteger
+        Dim chunkType As String = Nothing
+        Dim crcMismatch As Boolean
+        Dim chunk As NameRegistry = Nothing
+        Dim result As NameRegistry = Nothing
+        Do While nextState <> 0
+            result = ChunkSteps(nextState - 17)(nextState, callerState, stateStack, lengthBytes, length, crcStream, buffer, readEnd, readPosition, crcBytes, expectedCrc, typeBytes, chunkType, dataStream, dataLength, dataPosition, actualCrc, crcMismatch, chunk, fileStream)
+        Loop
+        Return result
+    End Function
+
+    ''' <summary>
+    ''' The text whose characters have the codes of source's bytes.
+    ''' </summary>
+    Public Shared Function GetText(source As Byte()) As String
+        Dim nextState As Integer = 26
+        Dim callerState As Integer
+        Dim stateStack As Integer() = Nothing
+        Dim text As String = Nothing
+        Dim bytes As Byte() = Nothing
+        Dim index As Integer
+        Dim current As Byte
+        Dim hasMore As Boolean
+        Dim result As String = Nothing
+        Do While nextState <> 0
+            Select Case nextState
+                Case 26
+                    result = BeginText(nextState, callerState, stateStack, text, bytes, index, current, hasMore, result, source)
+                Case 27
+                    result = AppendTextChar(nextState, callerState, stateStack, text, bytes, index, current, hasMore, result, source)
+                Case 28
+                    result = CheckTextLoop(nextState, callerState, stateStack, text, bytes, index, current, hasMore, result, source)
+                Case 29
+                    result = ReturnText(nextState, callerState, stateStack, text, bytes, index, current, hasMore, result, source)
+            End Select
+        Loop
+        Return result
+    End Function
+
+    ''' <summary>
+    ''' Reads the four CRC bytes that follow the data, then takes the type back from the start of
+    ''' crcStream and sets up the copy of the data.
+    ''' </summary>
+    Public Shared Function ReadCrcAndType( _
+        ByRef nextState As Integer, _
+        ByRef callerState As Integer, _
+        ByRef stateStack As Integer(), _
+        ByRef lengthBytes As Byte(), _
+        ByRef length As Long, _
+        ByRef crcStream As MemoryStream, _
+        ByRef buffer As Byte(), _
+        ByRef readEnd As Long, _
+        ByRef readPosition As Long, _
+        ByRef crcBytes As Byte(), _
+        ByRef expectedCrc As UInteger, _
+        ByRef typeBytes As Byte(), _
+        ByRef chunkType As String, _
+        ByRef dataStream As MemoryStream, _
+        ByRef dataLength As Long, _
+        ByRef dataPosition As Long, _
+        ByRef actualCrc As UInteger, _
+        ByRef crcMismatch As Boolean, _
+        ByRef chunk As NameRegistry, _
+        fileStream As FileStream) _
+        As NameRegistry
+
+        crcBytes = New Byte(3) {}
+        fileStream.Read(crcBytes, 0, 4)
+        expectedCrc = BigEndian(crcBytes)
+        crcStream.Seek(0L, SeekOrigin.Begin)
+        typeBytes = New Byte(3) {}
+        crcStream.Read(typeBytes, 0, 4)
+        chunkType = GetText(typeBytes)
+        dataStream = New MemoryStream
+        dataLength = length
+        dataPosition = 1L
+        nextState = 22
+        Return Nothing
+    End Function
+
     Public Shared Function ThrowInvalidImage( _
         ByRef nextState As Integer, _
         ByRef callerState As Integer, _
@@ -197,7 +396,7 @@ Partial Public NotInheritable Class StreamHelpers
 
         lengthBytes = New Byte(3) {}
         fileStream.Read(lengthBytes, 0, 4)
-        length = 342L
+        length = BigEndian(lengthBytes)
         crcStream = New MemoryStream
         buffer = New Byte(0) {}
         ' readEnd = length + 4 covers the four type bytes plus the data. readPosition starts at 1
