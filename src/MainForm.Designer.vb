@@ -51,7 +51,7 @@ Partial Class MainForm
         Me.MainMenu.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripMenuItem1, Me.ToolStripMenuItem2, Me.ToolStripMenuItem3, Me.ToolStripMenuItem4})
         Me.MainMenu.Location = New System.Drawing.Point(0, 0)
         Me.MainMenu.Name = "MainMenu"
-        Me.MainMenu.Size = New System.Drawing.Size(384, 24)
+        Me.MainMenu.Size = New System.Drawing.Size(720, 24)
         Me.MainMenu.Text = "MainMenu"
         '
         'ToolStripMenuItem1
@@ -169,13 +169,13 @@ Partial Class MainForm
         Me.OutputBox.Location = New System.Drawing.Point(12, 212)
         Me.OutputBox.Name = "OutputBox"
         Me.OutputBox.ReadOnly = True
-        Me.OutputBox.Size = New System.Drawing.Size(356, 60)
+        Me.OutputBox.Size = New System.Drawing.Size(696, 60)
         Me.OutputBox.TabIndex = 4
         Me.OutputBox.Text = ""
         '
         'MainForm
         '
-        Me.ClientSize = New System.Drawing.Size(384, 286)
+        Me.ClientSize = New System.Drawing.Size(720, 286)
         Me.Controls.Add(Me.Label1)
         Me.Controls.Add(Me.InputTextBox)
         Me.Controls.Add(Me.GroupBox1)

@@ -174,7 +174,7 @@ Public NotInheritable Class RequestState
     Public Shared Function AddRecordAndRead(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByVal failure As Exception, ByRef records As List(Of RecordBase), ByRef sourceReader As XmlReader, ByRef reader As XmlReader, ByRef nodeType As XmlNodeType, ByRef nodeName As String, ByRef hasNode As Boolean, ByRef result As RecordBase(), ByVal stream As Stream) As RecordBase()
         ' ReadOuterXml captures the element together with all its children as one record.
         records.Add(New XmlParseContext(reader.ReadOuterXml()))
-        hasNode = reader.Read()
+        hasNode = Not reader.EOF
         state = If(hasNode, 16, 22)
         Return Nothing
     End Function

@@ -321,7 +321,7 @@ Partial Public NotInheritable Class WebOperations
         ' own.
         items.Add(New XmlParseContext(current.ReadOuterXml))
 
-        hasMore = current.Read
+        hasMore = Not current.EOF
 
         If hasMore Then
             state = 16

@@ -205,8 +205,8 @@ Partial Public NotInheritable Class WebRequestHandler
 
         records.Add(New XmlParseContext(subReader.ReadOuterXml))
 
-        ' ReadOuterXml has already moved past the element, and Read then moves one node further.
-        hasMore = subReader.Read
+        ' ReadOuterXml has already moved to the node after the element, which is checked next.
+        hasMore = Not subReader.EOF
         state = If(hasMore, 16, 22)
         Return Nothing
     End Function
