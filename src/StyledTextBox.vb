@@ -228,6 +228,7 @@ Partial Public NotInheritable Class StyledTextBox
     Public Shared Sub StateSetDrawPlaceholder(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef msg As Integer, ByRef flag As Boolean, ByRef m As Message, control As StyledTextBox)
         ' Do not explain ed; its result is only negated into DrawPlaceholder before going to 27.
         control.DrawPlaceholder = Not control.ed()
+        control.Invalidate()
         state = 27
     End Sub
 
@@ -243,6 +244,7 @@ Partial Public NotInheritable Class StyledTextBox
         ' call.
         control.DrawPlaceholder = True
         control.BaseWndProc(m)
+        control.Invalidate()
         state = If(m.Msg = 15, 28, 31)
     End Sub
 

@@ -28,7 +28,6 @@ Public Class StyledTextBoxTests
     End Function
 
     Private Shared Function RedColumnsOnScreen(box As StyledTextBox) As List(Of Integer)
-        box.Refresh()
         Application.DoEvents()
         Using bitmap As New Bitmap(box.Width, box.Height)
             Using g As Graphics = Graphics.FromImage(bitmap)
