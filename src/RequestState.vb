@@ -4,10 +4,10 @@ Imports System.Net
 Imports System.Xml
 
 ''' <summary>
-''' Holds the lifecycle of one web request. IsBusy is set when a request starts and cleared only
-''' after its response has been parsed. IsCompleted is set at that same point. Each shared method is
-''' one step: it writes the next step number into state, and 0 marks a finished call whose return
-''' value is the result.
+''' Holds the lifecycle of one web request. IsBusy is set when a request starts and cleared once
+''' its response has been parsed or the request has failed. IsCompleted is set only when the
+''' response has been parsed. Each shared method is one step: it writes the next step number into
+''' state, and 0 marks a finished call whose return value is the result.
 ''' </summary>
 Public NotInheritable Class RequestState
     Inherits RequestBase
@@ -45,9 +45,16 @@ Public NotInheritable Class RequestState
     Public Shared Function EndResponse(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef completed As Boolean, ByRef records As RecordBase(), ByVal owner As RequestState, ByVal asyncResult As IAsyncResult) As RecordBase()
         ' The XML must be fully read into records before the stream is disposed a few lines down,
         ' because the reader pulls its data from that stream.
-        owner.Response = DirectCast(owner.Request, WebRequest).EndGetResponse(asyncResult)
-        owner.ResponseStream = DirectCast(owner.Response, WebResponse).GetResponseStream()
-        records = DirectCast(UseStdAsciiRulesDelayPromise(DirectCast(owner.ResponseStream, Stream)), RecordBase())
+        ' A failed request or reply disposes the stream and clears IsBusy before the error goes on.
+        Try
+            owner.Response = DirectCast(owner.Request, WebRequest).EndGetResponse(asyncResult)
+            owner.ResponseStream = DirectCast(owner.Response, WebResponse).GetResponseStream()
+            records = DirectCast(UseStdAsciiRulesDelayPromise(DirectCast(owner.ResponseStream, Stream)), RecordBase())
+        Catch
+            TryCast(owner.ResponseStream, Stream)?.Dispose()
+            owner.IsBusy = False
+            Throw
+        End Try
         DirectCast(owner.ResponseStream, Stream).Dispose()
         ' Clearing Request and Response stops the finished objects from being held. IsCompleted is
         ' set before IsBusy is cleared.

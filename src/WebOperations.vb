@@ -9,8 +9,8 @@ Partial Public NotInheritable Class WebOperations
     Public ActiveResponse As Object
     Public ResponseStream As Object
     ''' <summary>
-    ''' RequestSend sets IsBusy, and ResponseRead clears it only after the reply has been parsed. In
-    ''' this class, only ResponseRead sets IsCompleted.
+    ''' RequestSend sets IsBusy, and ResponseRead clears it once the reply has been parsed or the
+    ''' request has failed. In this class, only ResponseRead sets IsCompleted.
     ''' </summary>
     Public IsBusy As Boolean
     Public IsCompleted As Boolean
@@ -223,17 +223,24 @@ Partial Public NotInheritable Class WebOperations
 
     Shared Function ResponseRead(ByRef state As Integer, ByRef auxState As Integer, ByRef returnStack As Integer(), ByRef completed As Boolean, ByRef records() As RecordBase, client As WebOperations, asyncResult As IAsyncResult) As RecordBase()
         ' EndGetResponse waits if the reply has not arrived yet, and it rethrows any failure of
-        ' the request, such as a WebException for an HTTP error status. In that case none of the
-        ' fields below is reset.
-        client.ActiveResponse = DirectCast(client.ActiveRequest, Net.WebRequest).EndGetResponse(asyncResult)
-        client.ResponseStream = DirectCast(client.ActiveResponse, Net.WebResponse).GetResponseStream
+        ' the request, such as a WebException for an HTTP error status. In that case, as when the
+        ' reply cannot be parsed, the stream is disposed and IsBusy cleared before the failure goes
+        ' on, so the client can send again.
+        Try
+            client.ActiveResponse = DirectCast(client.ActiveRequest, Net.WebRequest).EndGetResponse(asyncResult)
+            client.ResponseStream = DirectCast(client.ActiveResponse, Net.WebResponse).GetResponseStream
 
-        ' Parsing finishes before the stream is disposed. The records are built from strings
-        ' returned by ReadOuterXml, not from the stream.
-        records = UseNewMaxArraySizegetFormatterAlgorithm(DirectCast(client.ResponseStream, IO.Stream))
+            ' Parsing finishes before the stream is disposed. The records are built from strings
+            ' returned by ReadOuterXml, not from the stream.
+            records = UseNewMaxArraySizegetFormatterAlgorithm(DirectCast(client.ResponseStream, IO.Stream))
+        Catch
+            TryCast(client.ResponseStream, IO.Stream)?.Dispose()
+            client.IsBusy = False
+            Throw
+        End Try
         DirectCast(client.ResponseStream, IO.Stream).Dispose()
 
-        ' Both references are cleared, and IsBusy drops only once the records are ready.
+        ' Both references are cleared, and IsBusy drops once the records are ready.
         client.ActiveResponse = Nothing
         client.ActiveRequest = Nothing
 

@@ -59,13 +59,20 @@ Partial Public NotInheritable Class WebRequestHandler
     End Function
 
     Public Shared Function EndDownload(ByRef state As Integer, ByRef reserved As Integer, ByRef stack As Integer(), ByRef complete As Boolean, ByRef records As RecordBase(), ByVal handler As WebRequestHandler, ByVal asyncResult As IAsyncResult) As RecordBase()
-        ' EndGetResponse rethrows any error from the request, and then the fields below are not
-        ' reset.
-        handler.Response = DirectCast(handler.Request, Net.WebRequest).EndGetResponse(asyncResult)
-        handler.ResponseStream = DirectCast(handler.Response, Net.WebResponse).GetResponseStream()
-        ' The whole reply is parsed before the stream is disposed below, because parsing reads
-        ' from that stream.
-        records = DirectCast(getCurrentInfoIsInputRedirected(DirectCast(handler.ResponseStream, IO.Stream)), RecordBase())
+        ' EndGetResponse rethrows any error from the request. Then, as when the reply cannot be
+        ' parsed, the stream is disposed and IsBusy cleared before the error goes on, so the
+        ' handler can send again.
+        Try
+            handler.Response = DirectCast(handler.Request, Net.WebRequest).EndGetResponse(asyncResult)
+            handler.ResponseStream = DirectCast(handler.Response, Net.WebResponse).GetResponseStream()
+            ' The whole reply is parsed before the stream is disposed below, because parsing reads
+            ' from that stream.
+            records = DirectCast(getCurrentInfoIsInputRedirected(DirectCast(handler.ResponseStream, IO.Stream)), RecordBase())
+        Catch
+            TryCast(handler.ResponseStream, IO.Stream)?.Dispose()
+            handler.IsBusy = False
+            Throw
+        End Try
 
         DirectCast(handler.ResponseStream, IO.Stream).Dispose()
         handler.Response = Nothing

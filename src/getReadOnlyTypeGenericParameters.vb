@@ -956,9 +956,10 @@ Partial Public NotInheritable Class StreamHelpers
         path As String) _
         As ParseContext
 
-        ' This FileStream overload asks for read and write access. A missing file, a read-only
-        ' file or one locked by another process raises an exception here.
-        fileStream = New FileStream(path, FileMode.Open)
+        ' The file is opened for reading only, so a read-only file or one that another process
+        ' reads opens too. A missing file, or one that another process has open for writing, raises
+        ' an exception here.
+        fileStream = New FileStream(path, FileMode.Open, FileAccess.Read)
         header = New Byte(7) {}
         ' A file shorter than eight bytes leaves the tail of header at zero.
         fileStream.Read(header, 0, 8)

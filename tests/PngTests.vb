@@ -79,7 +79,10 @@ Public Class PngTests
         Try
             ' Eight bytes and no more, so a reader that went on would fail at once, not on a length.
             IO.File.WriteAllBytes(path, Encoding.ASCII.GetBytes("GIF89a").Concat({CByte(3), CByte(0)}).ToArray())
-            Assert.Throws(Of ArgumentException)(Function() StreamHelpers.ReadImage(path))
+            ' A file that another reader holds open, sharing it for reading only, is read all the same.
+            Using holder As New FileStream(path, FileMode.Open, FileAccess.Read, FileShare.Read)
+                Assert.Throws(Of ArgumentException)(Function() StreamHelpers.ReadImage(path))
+            End Using
         Finally
             IO.File.Delete(path)
         End Try

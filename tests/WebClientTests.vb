@@ -89,6 +89,9 @@ Public Class WebClientTests
         Dim failure As WebException = Assert.Throws(Of WebException)(Function() client.End(pending))
         Assert.Equal(HttpStatusCode.NotFound, DirectCast(failure.Response, HttpWebResponse).StatusCode)
         failure.Response.Close()
+        ' The failed request no longer holds the client: the next one is sent, and fails the same way.
+        failure = Assert.Throws(Of WebException)(Function() client.End(client.Begin(1, 2, "k", Nothing, Nothing)))
+        failure.Response.Close()
     End Sub
 
     <Theory, MemberData(NameOf(Clients))>
