@@ -91,7 +91,7 @@ Public NotInheritable Class RequestState
     Public Shared Function AppendFirstValue(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasFirst As Boolean, ByRef hasSecond As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal firstValue As Integer, ByVal secondValue As Integer, ByVal keyText As String, ByVal owner As RequestState, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
         ' Only non-negative values are added, and zero counts. InvariantCulture keeps the text
         ' independent of the user's regional settings.
-        query = String.Concat(query, String.Format(CultureInfo.InvariantCulture, setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567266384), firstValue))
+        query = String.Concat(query, String.Format(CultureInfo.InvariantCulture, HiddenStrings.GetString(-567266384), firstValue))
         hasSecond = secondValue >= 0
         state = If(hasSecond, 5, 6)
         Return Nothing
@@ -100,18 +100,18 @@ Public NotInheritable Class RequestState
     Public Shared Function CheckElementName(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByVal failure As Exception, ByRef records As List(Of RecordBase), ByRef sourceReader As XmlReader, ByRef reader As XmlReader, ByRef nodeType As XmlNodeType, ByRef nodeName As String, ByRef hasNode As Boolean, ByRef result As RecordBase(), ByVal stream As Stream) As RecordBase()
         nodeName = reader.Name
         ' Only elements whose name equals this value become records. All others are passed over.
-        state = If(nodeName = setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567267210), 20, 19)
+        state = If(nodeName = HiddenStrings.GetString(-567267210), 20, 19)
         Return Nothing
     End Function
 
     Public Shared Function AppendKeyAndBuildUri(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasFirst As Boolean, ByRef hasSecond As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal firstValue As Integer, ByVal secondValue As Integer, ByVal keyText As String, ByVal owner As RequestState, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
         ' EscapeDataString percent-encodes reserved characters, so the key cannot break the query.
         ' For example, "a b&c" becomes "a%20b%26c".
-        query = String.Concat(query, String.Format(CultureInfo.InvariantCulture, setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567266415), Uri.EscapeDataString(keyText)))
+        query = String.Concat(query, String.Format(CultureInfo.InvariantCulture, HiddenStrings.GetString(-567266415), Uri.EscapeDataString(keyText)))
         ' This drops the final character of the assembled query. The query must be non-empty here,
         ' or Remove(-1) throws ArgumentOutOfRangeException.
         query = query.Remove(query.Length - 1)
-        requestUri = New Uri([Module].bb(owner), String.Concat(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567263238), query))
+        requestUri = New Uri([Module].bb(owner), String.Concat(HiddenStrings.GetString(-567263238), query))
         ' The busy flag decides the next step. BeginRequest is the step that sets it.
         isBusy = owner.IsBusy
         state = If(isBusy, 9, 10)
@@ -158,7 +158,7 @@ Public NotInheritable Class RequestState
         ' The same trimming rule applies when no key was appended: an empty query here makes
         ' Remove throw.
         query = query.Remove(query.Length - 1)
-        requestUri = New Uri([Module].bb(owner), String.Concat(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567263238), query))
+        requestUri = New Uri([Module].bb(owner), String.Concat(HiddenStrings.GetString(-567263238), query))
         isBusy = owner.IsBusy
         state = If(isBusy, 9, 10)
         Return Nothing
@@ -187,7 +187,7 @@ Public NotInheritable Class RequestState
     End Function
 
     Public Shared Function StartQuery(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasFirst As Boolean, ByRef hasSecond As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal firstValue As Integer, ByVal secondValue As Integer, ByVal keyText As String, ByVal owner As RequestState, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
-        query = setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567263262)
+        query = HiddenStrings.GetString(-567263262)
         ' A negative value means the parameter is omitted.
         hasFirst = firstValue >= 0
         state = If(hasFirst, 3, 4)
@@ -217,7 +217,7 @@ Public NotInheritable Class RequestState
     End Function
 
     Public Shared Function AppendSecondValue(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasFirst As Boolean, ByRef hasSecond As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal firstValue As Integer, ByVal secondValue As Integer, ByVal keyText As String, ByVal owner As RequestState, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
-        query = String.Concat(query, String.Format(CultureInfo.InvariantCulture, setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567266431), secondValue))
+        query = String.Concat(query, String.Format(CultureInfo.InvariantCulture, HiddenStrings.GetString(-567266431), secondValue))
         hasKey = keyText IsNot Nothing
         state = If(hasKey, 7, 8)
         Return Nothing

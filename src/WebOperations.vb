@@ -91,7 +91,7 @@ Partial Public NotInheritable Class WebOperations
     ''' </summary>
     Shared Function RequestAppendCount(ByRef state As Integer, ByRef auxState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasStart As Boolean, ByRef hasCount As Boolean, ByRef hasName As Boolean, ByRef requestUri As Uri, ByRef busy As Boolean, ByRef asyncResult As IAsyncResult, start As Integer, count As Integer, name As String, client As WebOperations, callback As AsyncCallback, asyncState As Object) As IAsyncResult
 
-        query &= String.Format(Globalization.CultureInfo.InvariantCulture, setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567266431), count)
+        query &= String.Format(Globalization.CultureInfo.InvariantCulture, HiddenStrings.GetString(-567266431), count)
         ' This is a reference test, so an empty string still counts as a name and is appended.
         ' Only Nothing leaves the name out.
         hasName = (CObj(name) IsNot Nothing)
@@ -122,7 +122,7 @@ Partial Public NotInheritable Class WebOperations
         query = query.Remove(query.Length - 1)
         ' The result of [Module].bb(client) is the base, and the fixed prefix plus query is
         ' resolved relative to it.
-        requestUri = New Uri([Module].bb(client), String.Concat(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567263848), query))
+        requestUri = New Uri([Module].bb(client), String.Concat(HiddenStrings.GetString(-567263848), query))
         ' A client whose IsBusy is still set from RequestSend goes to state 9 rather than 10.
         busy = (client.IsBusy)
         If busy Then
@@ -152,7 +152,7 @@ Partial Public NotInheritable Class WebOperations
     End Function
 
     Shared Function RequestStart(ByRef state As Integer, ByRef auxState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasStart As Boolean, ByRef hasCount As Boolean, ByRef hasName As Boolean, ByRef requestUri As Uri, ByRef busy As Boolean, ByRef asyncResult As IAsyncResult, start As Integer, count As Integer, name As String, client As WebOperations, callback As AsyncCallback, asyncState As Object) As IAsyncResult
-        query = setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567266376)
+        query = HiddenStrings.GetString(-567266376)
         ' A negative start leaves start out of the query, while zero is sent.
         hasStart = start >= 0
         If hasStart Then
@@ -185,7 +185,7 @@ Partial Public NotInheritable Class WebOperations
         nodeName = current.Name
         ' Only elements whose name equals this fixed string become records. All other elements
         ' take state 19.
-        If nodeName = setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567267210) Then
+        If nodeName = HiddenStrings.GetString(-567267210) Then
             state = 20
         Else
             state = 19
@@ -280,10 +280,10 @@ Partial Public NotInheritable Class WebOperations
 
         ' EscapeDataString percent-encodes reserved characters. For example, "a b&c" is sent as
         ' "a%20b%26c" and cannot split into extra query fields.
-        query &= String.Format(Globalization.CultureInfo.InvariantCulture, setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567266415), System.Uri.EscapeDataString(name))
+        query &= String.Format(Globalization.CultureInfo.InvariantCulture, HiddenStrings.GetString(-567266415), System.Uri.EscapeDataString(name))
         ' Applies the same trim of the last character as RequestBuildUri.
         query = query.Remove(query.Length - 1)
-        requestUri = New Uri([Module].bb(client), String.Concat(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567263848), query))
+        requestUri = New Uri([Module].bb(client), String.Concat(HiddenStrings.GetString(-567263848), query))
         busy = (client.IsBusy)
         If busy Then
             state = 9
@@ -297,7 +297,7 @@ Partial Public NotInheritable Class WebOperations
     Shared Function RequestAppendStart(ByRef state As Integer, ByRef auxState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasStart As Boolean, ByRef hasCount As Boolean, ByRef hasName As Boolean, ByRef requestUri As Uri, ByRef busy As Boolean, ByRef asyncResult As IAsyncResult, start As Integer, count As Integer, name As String, client As WebOperations, callback As AsyncCallback, asyncState As Object) As IAsyncResult
 
         ' The start value is formatted with InvariantCulture, like the count.
-        query &= String.Format(Globalization.CultureInfo.InvariantCulture, setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567266384), start)
+        query &= String.Format(Globalization.CultureInfo.InvariantCulture, HiddenStrings.GetString(-567266384), start)
 
         hasCount = (count >= 0)
         If hasCount Then

@@ -91,7 +91,7 @@ Partial Public NotInheritable Class WebRequestHandler
     Public Shared Function AppendStart(ByRef state As Integer, ByRef reserved As Integer, ByRef stack As Integer(), ByRef url As String, ByRef hasStart As Boolean, ByRef hasCount As Boolean, ByRef hasFilter As Boolean, ByRef requestUri As Uri, ByRef busy As Boolean, ByRef asyncResult As IAsyncResult, ByVal start As Integer, ByVal count As Integer, ByVal filter As String, ByVal handler As WebRequestHandler, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
         ' InvariantCulture keeps the number free of culture-specific separators, whatever the
         ' machine locale is.
-        url = url & String.Format(Globalization.CultureInfo.InvariantCulture, setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567266384), start)
+        url = url & String.Format(Globalization.CultureInfo.InvariantCulture, HiddenStrings.GetString(-567266384), start)
 
         ' This step tests count itself instead of going through CheckCount, using the same rule:
         ' zero is sent, and a negative value leaves it out.
@@ -110,7 +110,7 @@ Partial Public NotInheritable Class WebRequestHandler
     Public Shared Function CheckNodeName(ByRef state As Integer, ByRef reserved As Integer, ByRef stack As Integer(), ByVal ex As Exception, ByRef records As List(Of RecordBase), ByRef reader As Xml.XmlReader, ByRef subReader As Xml.XmlReader, ByRef nodeType As Xml.XmlNodeType, ByRef nodeName As String, ByRef hasMore As Boolean, ByRef result As RecordBase(), ByVal stream As IO.Stream) As RecordBase()
         nodeName = subReader.Name
         ' Only elements whose name matches go to 20. All other elements go to 19.
-        state = If(nodeName = setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567267210), 20, 19)
+        state = If(nodeName = HiddenStrings.GetString(-567267210), 20, 19)
         Return Nothing
     End Function
 
@@ -188,7 +188,7 @@ Partial Public NotInheritable Class WebRequestHandler
 
     Public Shared Function StartQuery(ByRef state As Integer, ByRef reserved As Integer, ByRef stack As Integer(), ByRef url As String, ByRef hasStart As Boolean, ByRef hasCount As Boolean, ByRef hasFilter As Boolean, ByRef requestUri As Uri, ByRef busy As Boolean, ByRef asyncResult As IAsyncResult, ByVal start As Integer, ByVal count As Integer, ByVal filter As String, ByVal handler As WebRequestHandler, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
 
-        url = setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567266376)
+        url = HiddenStrings.GetString(-567266376)
 
         ' A negative start leaves the start value out of the address. Zero is still sent.
         hasStart = If(start >= 0, True, False)
@@ -245,12 +245,12 @@ Partial Public NotInheritable Class WebRequestHandler
 
     Public Shared Function AppendFilter(ByRef state As Integer, ByRef reserved As Integer, ByRef stack As Integer(), ByRef url As String, ByRef hasStart As Boolean, ByRef hasCount As Boolean, ByRef hasFilter As Boolean, ByRef requestUri As Uri, ByRef busy As Boolean, ByRef asyncResult As IAsyncResult, ByVal start As Integer, ByVal count As Integer, ByVal filter As String, ByVal handler As WebRequestHandler, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
         ' The filter is escaped so that reserved characters in it cannot split or end the query.
-        url = url & String.Format(Globalization.CultureInfo.InvariantCulture, setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567266415), Uri.EscapeDataString(filter))
+        url = url & String.Format(Globalization.CultureInfo.InvariantCulture, HiddenStrings.GetString(-567266415), Uri.EscapeDataString(filter))
         ' Remove drops exactly one trailing character from the pieces appended so far. This step
         ' builds the address itself, the same way BuildUri does, so the two must be changed
         ' together.
         url = url.Remove(url.Length - 1)
-        requestUri = New Uri([Module].bb(handler), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567267231) & url)
+        requestUri = New Uri([Module].bb(handler), HiddenStrings.GetString(-567267231) & url)
         busy = handler.IsBusy
         ' State 9 is taken when this handler already has a download running, and 10 when it does
         ' not.
@@ -260,7 +260,7 @@ Partial Public NotInheritable Class WebRequestHandler
 
     Public Shared Function AppendCount(ByRef state As Integer, ByRef reserved As Integer, ByRef stack As Integer(), ByRef url As String, ByRef hasStart As Boolean, ByRef hasCount As Boolean, ByRef hasFilter As Boolean, ByRef requestUri As Uri, ByRef busy As Boolean, ByRef asyncResult As IAsyncResult, ByVal start As Integer, ByVal count As Integer, ByVal filter As String, ByVal handler As WebRequestHandler, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
         ' The count is formatted with the invariant culture, the same as start.
-        url = url & String.Format(Globalization.CultureInfo.InvariantCulture, setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567266431), count)
+        url = url & String.Format(Globalization.CultureInfo.InvariantCulture, HiddenStrings.GetString(-567266431), count)
         hasFilter = filter IsNot Nothing
         state = If(hasFilter, 7, 8)
         Return Nothing
@@ -270,7 +270,7 @@ Partial Public NotInheritable Class WebRequestHandler
         ' Drops exactly one trailing character from the appended pieces before the address is made
         ' absolute. AppendFilter repeats these steps for the filtered path.
         url = url.Remove(url.Length - 1)
-        requestUri = New Uri([Module].bb(handler), setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567267231) & url)
+        requestUri = New Uri([Module].bb(handler), HiddenStrings.GetString(-567267231) & url)
         busy = handler.IsBusy
         ' State 9 is taken when this handler already has a download running, and 10 when it does
         ' not.

@@ -137,7 +137,7 @@ Partial Public NotInheritable Class XmlParseContext
         ' Uses the same name comparison as TXNNWaitHandle, but this one stores into elementName. A
         ' match goes to 33, anything else to 32.
         elementName = currentReader.Name
-        Dim matched As Int32 = If(elementName = setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567267210), 1, 0)
+        Dim matched As Int32 = If(elementName = HiddenStrings.GetString(-567267210), 1, 0)
         nextState = If(matched = 1, 32 + 1, 32)
     End Sub
     Public Shared Sub IsExplicitlyDereferencedgetBufferWidth(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
@@ -158,28 +158,28 @@ Partial Public NotInheritable Class XmlParseContext
         ' chosen (CInt, CBool, CChar, or a wrap in Integer?, Boolean? or Char?) decides which
         ' overload of the same-named member receives the value. Changing one conversion can route
         ' a value to a different overload.
-        context.en(CInt(currentReader.GetAttribute(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567263272))))
-        context.ep(CInt(currentReader.GetAttribute(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567263275))))
-        context.bh(New Integer?(CInt(currentReader.GetAttribute(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567263302)))))
-        context.bg(currentReader.GetAttribute(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567263349)))
-        context.bg(New Boolean?(CBool(currentReader.GetAttribute(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567263334)))))
-        context.en(CBool(currentReader.GetAttribute(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264151))))
-        context.ep(CBool(currentReader.GetAttribute(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264132))))
-        context.bi(New Integer?(CInt(currentReader.GetAttribute(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264180)))))
-        context.bg(New Integer?(CInt(currentReader.GetAttribute(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567267251)))))
-        context.bh(currentReader.GetAttribute(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567267322)))
-        context.bl(New Integer?(CInt(currentReader.GetAttribute(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264167)))))
-        context.el(CInt(currentReader.GetAttribute(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264216))))
-        context.en(currentReader.GetAttribute(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264195)))
-        context.bg(New Char?(CChar(currentReader.GetAttribute(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567267079)))))
-        context.em(CInt(currentReader.GetAttribute(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264253))))
-        context.eq(currentReader.GetAttribute(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264233)))
-        context.eo(CInt(currentReader.GetAttribute(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264028))))
-        context.bk(New Integer?(CInt(currentReader.GetAttribute(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567267271)))))
-        context.bi(currentReader.GetAttribute(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567267275)))
-        context.el(currentReader.GetAttribute(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264053)))
-        context.bj(currentReader.GetAttribute(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264060)))
-        context.bj(New Integer?(CInt(currentReader.GetAttribute(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264045)))))
+        context.en(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567263272))))
+        context.ep(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567263275))))
+        context.bh(New Integer?(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567263302)))))
+        context.bg(currentReader.GetAttribute(HiddenStrings.GetString(-567263349)))
+        context.bg(New Boolean?(CBool(currentReader.GetAttribute(HiddenStrings.GetString(-567263334)))))
+        context.en(CBool(currentReader.GetAttribute(HiddenStrings.GetString(-567264151))))
+        context.ep(CBool(currentReader.GetAttribute(HiddenStrings.GetString(-567264132))))
+        context.bi(New Integer?(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567264180)))))
+        context.bg(New Integer?(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567267251)))))
+        context.bh(currentReader.GetAttribute(HiddenStrings.GetString(-567267322)))
+        context.bl(New Integer?(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567264167)))))
+        context.el(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567264216))))
+        context.en(currentReader.GetAttribute(HiddenStrings.GetString(-567264195)))
+        context.bg(New Char?(CChar(currentReader.GetAttribute(HiddenStrings.GetString(-567267079)))))
+        context.em(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567264253))))
+        context.eq(currentReader.GetAttribute(HiddenStrings.GetString(-567264233)))
+        context.eo(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567264028))))
+        context.bk(New Integer?(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567267271)))))
+        context.bi(currentReader.GetAttribute(HiddenStrings.GetString(-567267275)))
+        context.el(currentReader.GetAttribute(HiddenStrings.GetString(-567264053)))
+        context.bj(currentReader.GetAttribute(HiddenStrings.GetString(-567264060)))
+        context.bj(New Integer?(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567264045)))))
         ' GetAttribute does not move the reader, so IsEmptyElement still describes the element
         ' whose attributes were just copied. A non-empty element goes to 35, and a self-closing
         ' one to 34.
@@ -215,7 +215,7 @@ Partial Public NotInheritable Class XmlParseContext
         ' Compares the current node's name to the same name that FullTrustAllsetFieldNames checks.
         ' A match goes to 38, otherwise 37.
         nodeName = currentReader.Name
-        Dim stateValue As Int32 = If(nodeName = setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567267210), 37 + 1, 37)
+        Dim stateValue As Int32 = If(nodeName = HiddenStrings.GetString(-567267210), 37 + 1, 37)
         nextState = stateValue
     End Sub
     Public Shared Sub SetNumberOfFramesStartingMigrated(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext, ByVal value As Int32)

@@ -338,7 +338,7 @@ Partial Public NotInheritable Class StreamHelpers
 
         ' ArgumentException here, as opposed to the base Exception from ThrowBadChunk, lets a
         ' handler tell the two failures apart by type.
-        Throw New ArgumentException(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567265133))
+        Throw New ArgumentException(HiddenStrings.GetString(-567265133))
     End Function
 
     Public Shared Function CreateChunk( _
@@ -489,7 +489,7 @@ Partial Public NotInheritable Class StreamHelpers
 
         ' Raises a base Exception, unlike ThrowInvalidImage's ArgumentException, so a handler that
         ' catches only ArgumentException does not catch this one.
-        Throw New Exception(setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264950))
+        Throw New Exception(HiddenStrings.GetString(-567264950))
     End Function
 
     Public Shared Function AddChunkAndReadNext( _
@@ -510,7 +510,7 @@ Partial Public NotInheritable Class StreamHelpers
         ' step land in the list in file order.
         chunks.Add(chunk)
         chunk = GuidPropertySetMaskGenerationMethod(fileStream)
-        isEnd = chunk.bn() = setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264276)
+        isEnd = chunk.bn() = HiddenStrings.GetString(-567264276)
         ' Any chunk other than the end chunk gives 5, and the end chunk gives 7. This uses the
         ' same name comparison as CheckEndChunk, so change both together.
         nextState = If(Not isEnd, 1, 0) * -2 + 7
@@ -916,7 +916,7 @@ Partial Public NotInheritable Class StreamHelpers
         path As String) _
         As ParseContext
 
-        isEnd = chunk.bn() = setBackgroundColorFSource.setXmlFieldOrderBarrierPhaseFinished(-567264276)
+        isEnd = chunk.bn() = HiddenStrings.GetString(-567264276)
         ' A chunk that is not the end chunk gives 5, and the end chunk gives 7.
         nextState = If(Not isEnd, 1, 0) * -2 + 7
         Return Nothing

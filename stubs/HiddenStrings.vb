@@ -3,8 +3,8 @@
 ''' gives a name of its own, "s" followed by the id's digits without the sign, so every chunk name,
 ''' query piece, XML name and message that the code asks for is such a name.
 ''' </summary>
-Public NotInheritable Class setBackgroundColorFSource
-    Public Shared Function setXmlFieldOrderBarrierPhaseFinished(id As Integer) As String
+Public NotInheritable Class HiddenStrings
+    Public Shared Function GetString(id As Integer) As String
         Return "s" & Math.Abs(CLng(id)).ToString(Globalization.CultureInfo.InvariantCulture)
     End Function
 End Class
