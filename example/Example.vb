@@ -15,7 +15,7 @@ Module Example
                 ShowRecords("WebRequestHandler", New WebRequestHandler With {.BaseAddress = New Uri(args(1))})
             Case "adler"
                 Using stream As FileStream = File.OpenRead(args(1))
-                    Console.WriteLine(Adler32Reader.getApplicationUrlUMALQURA(1UI, stream).ToString("X8"))
+                    Console.WriteLine(Adler32Reader.ComputeFrom(1UI, stream).ToString("X8"))
                 End Using
             Case "textbox"
                 ShowTextBoxes()

@@ -1,12 +1,12 @@
 Partial Public NotInheritable Class NameRegistry
 
     ''' <summary>
-    ''' The Equals steps compare only bn() and Id, so Code, Name and Data play no part in equality.
+    ''' The Equals steps compare only the name and the CRC, so Length and Data play no part in equality.
     ''' </summary>
-    Public Code As UInteger
+    Public Length As UInteger
     Public Name As String
     Public Data As Object
-    Public Id As UInteger
+    Public Crc As UInteger
     Public Shared AllKeys As List(Of String)
     Public Shared MainKeys As List(Of String)
     Public Shared ExtraKeys As List(Of String)
@@ -15,14 +15,14 @@ Partial Public NotInheritable Class NameRegistry
         InitializeKeyLists(0, 0, Nothing)
     End Sub
 
-    Public Sub New(code As UInteger, name As String, data As IO.MemoryStream, id As UInteger)
-        Me.Code = code
+    Public Sub New(length As UInteger, name As String, data As IO.MemoryStream, crc As UInteger)
+        Me.Length = length
         Me.Name = name
         Me.Data = data
-        Me.Id = id
+        Me.Crc = crc
     End Sub
 
-    Public Function bn() As String
+    Public Function GetName() As String
         Return GetName(0, 0, Nothing, Nothing, Me)
     End Function
 
@@ -91,7 +91,7 @@ Partial Public NotInheritable Class NameRegistry
 
         ' And evaluates both sides. If left or right is Nothing, this throws
         ' NullReferenceException.
-        matches = ((left.bn() = right.bn()) And (left.Id = right.Id))
+        matches = ((left.GetName() = right.GetName()) And (left.Crc = right.Crc))
 
         If matches Then
             state = 5

@@ -45,12 +45,12 @@ Public NotInheritable Class ParseContext
         Me.Chunks = chunks
         Dim data As Byte() = DirectCast(chunks(0).Data, MemoryStream).ToArray()
         Header = New ResultReader With {
-            .FirstNumber = StreamHelpers.BigEndian(data, 0),
-            .SecondNumber = StreamHelpers.BigEndian(data, 4),
-            .ObjectKind = CType(data(8), ObjectKindEnum),
-            .State = CType(data(9), ParseState),
-            .ResultKind = CType(data(10), ResultKindEnum),
-            .ScopeKind = CType(data(11), ScopeKindEnum),
-            .Flags = CType(data(12), ParseFlags)}
+            .Width = StreamHelpers.BigEndian(data, 0),
+            .Height = StreamHelpers.BigEndian(data, 4),
+            .BitDepth = CType(data(8), ObjectKindEnum),
+            .ColorType = CType(data(9), ParseState),
+            .CompressionMethod = CType(data(10), ResultKindEnum),
+            .FilterMethod = CType(data(11), ScopeKindEnum),
+            .InterlaceMethod = CType(data(12), ParseFlags)}
     End Sub
 End Class

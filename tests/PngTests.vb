@@ -25,16 +25,16 @@ Public Class PngTests
 
     <Fact>
     Public Sub SignatureCheckAcceptsOnlyTheEightPngBytes()
-        Assert.True(StreamHelpers.SafeProcessHandleIsReadOnly(CType(Signature.Clone(), Byte())))
+        Assert.True(StreamHelpers.IsPngSignature(CType(Signature.Clone(), Byte())))
         ' A wrong first byte must stay refused though the seven after it match, and a wrong last
         ' byte shows that the compare reaches the end.
         For Each index As Integer In {0, 7}
             Dim bytes As Byte() = CType(Signature.Clone(), Byte())
             bytes(index) = CByte(bytes(index) Xor 1)
-            Assert.False(StreamHelpers.SafeProcessHandleIsReadOnly(bytes), "byte " & index)
+            Assert.False(StreamHelpers.IsPngSignature(bytes), "byte " & index)
         Next
-        Assert.False(StreamHelpers.SafeProcessHandleIsReadOnly(Signature.Take(7).ToArray()))
-        Assert.False(StreamHelpers.SafeProcessHandleIsReadOnly(Signature.Concat({CByte(0)}).ToArray()))
+        Assert.False(StreamHelpers.IsPngSignature(Signature.Take(7).ToArray()))
+        Assert.False(StreamHelpers.IsPngSignature(Signature.Concat({CByte(0)}).ToArray()))
     End Sub
 
     <Fact>
@@ -44,11 +44,11 @@ Public Class PngTests
             Dim file As Byte() = IO.File.ReadAllBytes(path)
             Using stream As New FileStream(path, FileMode.Open, FileAccess.Read)
                 stream.Position = 8
-                Dim chunk As NameRegistry = StreamHelpers.GuidPropertySetMaskGenerationMethod(stream)
-                Assert.Equal("IHDR", chunk.bn())
-                Assert.Equal(13UI, chunk.Code)
+                Dim chunk As NameRegistry = StreamHelpers.ReadChunk(stream)
+                Assert.Equal("IHDR", chunk.GetName())
+                Assert.Equal(13UI, chunk.Length)
                 Assert.Equal(file.Skip(16).Take(13).ToArray(), DirectCast(chunk.Data, MemoryStream).ToArray())
-                Assert.Equal(BigEndian(file, 29), chunk.Id)
+                Assert.Equal(BigEndian(file, 29), chunk.Crc)
                 ' The chunk was read to the end of its CRC and no further: the next one follows.
                 Assert.Equal(33L, stream.Position)
             End Using
@@ -66,7 +66,7 @@ Public Class PngTests
             IO.File.WriteAllBytes(path, file)
             Using stream As New FileStream(path, FileMode.Open, FileAccess.Read)
                 stream.Position = 8
-                Assert.Throws(Of Exception)(Function() StreamHelpers.GuidPropertySetMaskGenerationMethod(stream))
+                Assert.Throws(Of Exception)(Function() StreamHelpers.ReadChunk(stream))
             End Using
         Finally
             IO.File.Delete(path)
@@ -97,20 +97,20 @@ Public Class PngTests
 
     <Fact>
     Public Sub Adler32GivesTheStandardValues()
-        Assert.Equal(&H11E60398UI, Adler32Reader.getApplicationUrlUMALQURA(1UI, New MemoryStream(Encoding.ASCII.GetBytes("Wikipedia"))))
+        Assert.Equal(&H11E60398UI, Adler32Reader.ComputeFrom(1UI, New MemoryStream(Encoding.ASCII.GetBytes("Wikipedia"))))
         ' Continuing from the value of "Wiki" (s2 in the high half, s1 in the low) gives the whole.
-        Dim wiki As UInteger = Adler32Reader.getApplicationUrlUMALQURA(1UI, New MemoryStream(Encoding.ASCII.GetBytes("Wiki")))
-        Assert.Equal(&H11E60398UI, Adler32Reader.getApplicationUrlUMALQURA(wiki, New MemoryStream(Encoding.ASCII.GetBytes("pedia"))))
+        Dim wiki As UInteger = Adler32Reader.ComputeFrom(1UI, New MemoryStream(Encoding.ASCII.GetBytes("Wiki")))
+        Assert.Equal(&H11E60398UI, Adler32Reader.ComputeFrom(wiki, New MemoryStream(Encoding.ASCII.GetBytes("pedia"))))
         ' Sums past 65521 wrap (value from zlib.adler32 of 5000 bytes &HFF).
-        Assert.Equal(&H54B27596UI, Adler32Reader.getApplicationUrlUMALQURA(1UI, New MemoryStream(Enumerable.Repeat(CByte(255), 5000).ToArray())))
-        Assert.Equal(1UI, Adler32Reader.getApplicationUrlUMALQURA(1UI, New MemoryStream()))
+        Assert.Equal(&H54B27596UI, Adler32Reader.ComputeFrom(1UI, New MemoryStream(Enumerable.Repeat(CByte(255), 5000).ToArray())))
+        Assert.Equal(1UI, Adler32Reader.ComputeFrom(1UI, New MemoryStream()))
     End Sub
 
     <Fact>
     Public Sub Crc32GivesTheStandardValueFromTheStreamPosition()
         Dim stream As New MemoryStream(Encoding.ASCII.GetBytes("xx123456789"))
         stream.Position = 2
-        Assert.Equal(&HCBF43926UI, DateWordTokengetIsNumericScalar.ek(stream))
+        Assert.Equal(&HCBF43926UI, Crc32.Compute(stream))
     End Sub
 
     <Fact>
@@ -129,18 +129,18 @@ Public Class PngTests
             Using stream As New FileStream(path, FileMode.Open, FileAccess.Read)
                 stream.Position = 8
                 Do
-                    chunks.Add(StreamHelpers.GuidPropertySetMaskGenerationMethod(stream))
-                Loop Until chunks.Last().bn() = "IEND"
+                    chunks.Add(StreamHelpers.ReadChunk(stream))
+                Loop Until chunks.Last().GetName() = "IEND"
                 Assert.Equal(stream.Length, stream.Position)
             End Using
             Dim header As ResultReader = New ParseContext(chunks).Header
-            Assert.Equal(3UI, header.FirstNumber)
-            Assert.Equal(2UI, header.SecondNumber)
-            Assert.Equal(ParseContext.ObjectKindEnum.Bits8, header.ObjectKind)
-            Assert.Equal(ParseContext.ParseState.TruecolorAlpha, header.State)
-            Assert.Equal(ParseContext.ResultKindEnum.Deflate, header.ResultKind)
-            Assert.Equal(ParseContext.ScopeKindEnum.Adaptive, header.ScopeKind)
-            Assert.Equal(ParseContext.ParseFlags.None, header.Flags)
+            Assert.Equal(3UI, header.Width)
+            Assert.Equal(2UI, header.Height)
+            Assert.Equal(ParseContext.ObjectKindEnum.Bits8, header.BitDepth)
+            Assert.Equal(ParseContext.ParseState.TruecolorAlpha, header.ColorType)
+            Assert.Equal(ParseContext.ResultKindEnum.Deflate, header.CompressionMethod)
+            Assert.Equal(ParseContext.ScopeKindEnum.Adaptive, header.FilterMethod)
+            Assert.Equal(ParseContext.ParseFlags.None, header.InterlaceMethod)
         Finally
             IO.File.Delete(path)
         End Try

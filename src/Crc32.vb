@@ -4,11 +4,11 @@ Imports System.IO
 ''' The CRC-32 that PNG chunks carry: reflected polynomial &amp;HEDB88320, with the start value and
 ''' the final XOR both &amp;HFFFFFFFF.
 ''' </summary>
-Public NotInheritable Class DateWordTokengetIsNumericScalar
+Public NotInheritable Class Crc32
     ''' <summary>
     ''' The CRC-32 of the stream from its position to its end.
     ''' </summary>
-    Public Shared Function ek(ByVal stream As Stream) As UInteger
+    Public Shared Function Compute(ByVal stream As Stream) As UInteger
         Dim crc As UInteger = &HFFFFFFFFUI
         Dim value As Integer = stream.ReadByte()
         Do While value >= 0

@@ -7,17 +7,17 @@ Partial Public NotInheritable Class Adler32Reader
     ''' Runs once, before any shared member of this class is first used.
     ''' </summary>
     Shared Sub New()
-        scaleModifierSymbol()
+        InitMethodPointers()
     End Sub
 
-    Public Shared Sub scaleModifierSymbol()
+    Public Shared Sub InitMethodPointers()
         MethodPointers = GetType(Adler32Reader).GetMethods(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static).Select(Function(method) method.MethodHandle.GetFunctionPointer()).ToArray()
     End Sub
 
     ''' <summary>
     ''' The Adler-32 of the stream from its position to its end, continued from initial.
     ''' </summary>
-    Public Shared Function getApplicationUrlUMALQURA(initial As UInteger, stream As Stream) As UInteger
+    Public Shared Function ComputeFrom(initial As UInteger, stream As Stream) As UInteger
         Dim nextState As Integer = 1
         Dim callerState As Integer
         Dim stateStack As Integer() = Nothing
@@ -60,9 +60,9 @@ Partial Public NotInheritable Class Adler32Reader
         stream As Stream) _
         As UInteger
         hasData = bytesRead <> 0
-        ' Worked values: with data left, (0 - 1) * -1 * -2 + 4 = 2. At end of stream, (1 - 1) * -1
-        ' * -2 + 4 = 4. A read count of 0 is the only end-of-stream signal.
-        nextState = (If(Not hasData, 1, 0) + -1) * -1 * -2 + 4
+        ' With data left this gives 2, and at the end of the stream 4. A read count of 0 is the only
+        ' end-of-stream signal.
+        nextState = If(hasData, 2, 4)
         Return Nothing
     End Function
 
@@ -88,7 +88,7 @@ Partial Public NotInheritable Class Adler32Reader
 
     Public Shared Function Compute(ByRef nextState As Integer, ByRef callerState As Integer, ByRef stateStack As Integer(), ByRef checksum As UInteger, stream As Stream) As UInteger
         ' Starts Adler-32 from 1, the standard initial value (s1 = 1, s2 = 0).
-        checksum = getApplicationUrlUMALQURA(1UI, stream)
+        checksum = ComputeFrom(1UI, stream)
         nextState = 0
         Return checksum
     End Function
@@ -110,17 +110,14 @@ Partial Public NotInheritable Class Adler32Reader
         ' s1 is updated before s2, and s2 adds the new s1, so swapping these steps changes every
         ' checksum. 65521 is the Adler-32 modulus, the largest prime below 65536, so after each
         ' update both sums fit in 16 bits before ReturnChecksum shifts them.
-        Dim newS1 As UInteger = CUInt((CLng(s1) + CLng(buffer(0))) Mod 65521L)
-        s1 = newS1
-        Dim newS2 As UInteger = CUInt((CLng(s2) + CLng(s1)) Mod 65521L)
-        s2 = newS2
+        s1 = CUInt((CLng(s1) + CLng(buffer(0))) Mod 65521L)
+        s2 = CUInt((CLng(s2) + CLng(s1)) Mod 65521L)
         ' buffer(0) was filled by the previous read, so each byte is summed once before the next
         ' one is fetched. The new read count decides whether another pass runs.
-        Dim read As Integer = stream.Read(buffer, 0, 1)
-        bytesRead = read
+        bytesRead = stream.Read(buffer, 0, 1)
         hasData = bytesRead <> 0
         ' Same branch values as CheckBytesRead: 2 while bytes remain, and 4 once Read returns 0.
-        nextState = (If(Not hasData, 1, 0) + -1) * -1 * -2 + 4
+        nextState = If(hasData, 2, 4)
         Return Nothing
     End Function
 
@@ -215,7 +212,7 @@ Partial Public NotInheritable Class StreamHelpers
     ''' <summary>
     ''' Whether bytes are the eight bytes of the PNG signature.
     ''' </summary>
-    Public Shared Function SafeProcessHandleIsReadOnly(bytes As Byte()) As Boolean
+    Public Shared Function IsPngSignature(bytes As Byte()) As Boolean
         Dim nextState As Integer = 8
         Dim callerState As Integer
         Dim stateStack As Integer() = Nothing
@@ -231,7 +228,7 @@ Partial Public NotInheritable Class StreamHelpers
     ''' <summary>
     ''' Reads one chunk (length, type, data and CRC) from the file's position and checks its CRC.
     ''' </summary>
-    Public Shared Function GuidPropertySetMaskGenerationMethod(fileStream As FileStream) As NameRegistry
+    Public Shared Function ReadChunk(fileStream As FileStream) As NameRegistry
         Dim nextState As Integer = 17
         Dim callerState As Integer
         Dim stateStack As Integer() = Nothing
@@ -423,7 +420,7 @@ Partial Public NotInheritable Class StreamHelpers
 
         ' Bytes left give 27, and none left gives 29. A Nothing source fails here at bytes.Length.
         hasMore = index < bytes.Length
-        nextState = (If(Not hasMore, 1, 0) + -1) * -1 * -2 + 29
+        nextState = If(hasMore, 27, 29)
         Return Nothing
     End Function
 
@@ -460,7 +457,7 @@ Partial Public NotInheritable Class StreamHelpers
         As Boolean
 
         ' Same branch values as NextSignatureByte: 14 past the end, 10 otherwise.
-        nextState = (If(index > lastIndex, 1, 0) + -1) * -1 * -4 + 14
+        nextState = If(index > lastIndex, 14, 10)
         Return False
     End Function
 
@@ -509,11 +506,11 @@ Partial Public NotInheritable Class StreamHelpers
         ' The current chunk is added before the next one is read, so chunks passed through this
         ' step land in the list in file order.
         chunks.Add(chunk)
-        chunk = GuidPropertySetMaskGenerationMethod(fileStream)
-        isEnd = chunk.bn() = HiddenStrings.GetString(-567264276)
+        chunk = ReadChunk(fileStream)
+        isEnd = chunk.GetName() = HiddenStrings.GetString(-567264276)
         ' Any chunk other than the end chunk gives 5, and the end chunk gives 7. This uses the
         ' same name comparison as CheckEndChunk, so change both together.
-        nextState = If(Not isEnd, 1, 0) * -2 + 7
+        nextState = If(isEnd, 7, 5)
         Return Nothing
     End Function
 
@@ -542,7 +539,7 @@ Partial Public NotInheritable Class StreamHelpers
 
         ' dataPosition past dataLength gives 23, otherwise 21. The copy includes dataLength
         ' itself.
-        nextState = (If(dataPosition > dataLength, 1, 0) + -1) * -1 * -2 + 23
+        nextState = If(dataPosition > dataLength, 23, 21)
         Return Nothing
     End Function
 
@@ -561,7 +558,7 @@ Partial Public NotInheritable Class StreamHelpers
 
         mismatch = Not (PngSignature(index) = bytes(index))
         ' Equal bytes give 12, and a differing byte gives 11.
-        nextState = If(Not mismatch, 1, 0) * 1 + 11
+        nextState = If(mismatch, 11, 12)
         Return False
     End Function
 
@@ -624,14 +621,12 @@ Partial Public NotInheritable Class StreamHelpers
         ' ChrW maps each byte to the character with the same code, so there is no multi-byte
         ' decoding. For example, byte 233 becomes "é", and a two-byte UTF-8 sequence becomes two
         ' characters.
-        Dim value As String = text & ChrW(current)
-        text = value
-        Dim nextIndex As Integer = index + 1
-        index = nextIndex
+        text &= ChrW(current)
+        index += 1
         hasMore = index < bytes.Length
         ' Same branch values as CheckTextLoop. index is advanced before the test, so the last byte
         ' is appended exactly once.
-        nextState = (If(Not hasMore, 1, 0) + -1) * -1 * -2 + 29
+        nextState = If(hasMore, 27, 29)
         Return Nothing
     End Function
 
@@ -661,7 +656,7 @@ Partial Public NotInheritable Class StreamHelpers
         As ParseContext
 
         chunks = New List(Of NameRegistry)
-        chunk = GuidPropertySetMaskGenerationMethod(fileStream)
+        chunk = ReadChunk(fileStream)
         nextState = 6
         Return Nothing
     End Function
@@ -727,7 +722,7 @@ Partial Public NotInheritable Class StreamHelpers
         crcStream.Read(buffer, 0, 1)
         dataStream.WriteByte(buffer(0))
         dataPosition = dataPosition + 1L
-        nextState = (If(dataPosition > dataLength, 1, 0) + -1) * -1 * -2 + 23
+        nextState = If(dataPosition > dataLength, 23, 21)
         Return Nothing
     End Function
 
@@ -792,7 +787,7 @@ Partial Public NotInheritable Class StreamHelpers
         As NameRegistry
 
         ' readPosition past readEnd gives 20, otherwise 18. The loop includes readEnd itself.
-        nextState = (If(readPosition > readEnd, 1, 0) + -1) * -1 * -2 + 20
+        nextState = If(readPosition > readEnd, 20, 18)
         Return Nothing
     End Function
 
@@ -824,7 +819,7 @@ Partial Public NotInheritable Class StreamHelpers
         ' covers. The length field stays out.
         crcStream.WriteByte(buffer(0))
         readPosition = readPosition + 1L
-        nextState = (If(readPosition > readEnd, 1, 0) + -1) * -1 * -2 + 20
+        nextState = If(readPosition > readEnd, 20, 18)
         Return Nothing
     End Function
 
@@ -844,7 +839,7 @@ Partial Public NotInheritable Class StreamHelpers
         index += 1
         ' index past lastIndex gives 14, otherwise -4 + 14 = 10. index runs from 0 to lastIndex
         ' inclusive, so all eight bytes are compared when every byte matches.
-        nextState = (If(index > lastIndex, 1, 0) + -1) * -1 * -4 + 14
+        nextState = If(index > lastIndex, 14, 10)
         Return False
     End Function
 
@@ -873,10 +868,10 @@ Partial Public NotInheritable Class StreamHelpers
 
         ' Rewind first, because the writes left the position at the end of the stream.
         crcStream.Seek(0L, SeekOrigin.Begin)
-        actualCrc = DateWordTokengetIsNumericScalar.ek(crcStream)
+        actualCrc = Crc32.Compute(crcStream)
         crcMismatch = Not (expectedCrc = actualCrc)
         ' A matching CRC gives 25, and a mismatch gives 24.
-        nextState = If(Not crcMismatch, 1, 0) * 1 + 24
+        nextState = If(crcMismatch, 24, 25)
         Return Nothing
     End Function
 
@@ -898,7 +893,7 @@ Partial Public NotInheritable Class StreamHelpers
         ' lengths give 15. Length is checked first because CompareSignatureByte indexes bytes with
         ' the signature's indexes.
         lengthMatches = bytes.Length = PngSignature.Length
-        nextState = If(Not lengthMatches, 1, 0) * 6 + 9
+        nextState = If(lengthMatches, 9, 15)
         Return False
     End Function
 
@@ -916,9 +911,9 @@ Partial Public NotInheritable Class StreamHelpers
         path As String) _
         As ParseContext
 
-        isEnd = chunk.bn() = HiddenStrings.GetString(-567264276)
+        isEnd = chunk.GetName() = HiddenStrings.GetString(-567264276)
         ' A chunk that is not the end chunk gives 5, and the end chunk gives 7.
-        nextState = If(Not isEnd, 1, 0) * -2 + 7
+        nextState = If(isEnd, 7, 5)
         Return Nothing
     End Function
 
@@ -963,9 +958,9 @@ Partial Public NotInheritable Class StreamHelpers
         header = New Byte(7) {}
         ' A file shorter than eight bytes leaves the tail of header at zero.
         fileStream.Read(header, 0, 8)
-        isInvalid = Not SafeProcessHandleIsReadOnly(header)
+        isInvalid = Not IsPngSignature(header)
         ' A passing check gives 4, and a failing one gives 3.
-        nextState = If(Not isInvalid, 1, 0) * 1 + 3
+        nextState = If(isInvalid, 3, 4)
         Return Nothing
     End Function
 End Class
