@@ -21,13 +21,13 @@ Partial Public NotInheritable Class StyledTextBox
     ''' <summary>
     ''' Shared, so one array serves every instance.
     ''' </summary>
-    Public Shared NativeHandles As IntPtr()
+    Public Shared MethodPointers As IntPtr()
 
     ''' <summary>
     ''' A shared constructor runs once per type, before the first instance or shared member is used.
     ''' </summary>
     Shared Sub New()
-        BlackgetCoClass()
+        InitMethodPointers()
     End Sub
 
     ''' <summary>
@@ -64,7 +64,7 @@ Partial Public NotInheritable Class StyledTextBox
     Private Shared ReadOnly MessageSteps As MessageStep() = {AddressOf StateCheckSetFocus, AddressOf StateCheckKillFocus, AddressOf StateGoToSetDrawPlaceholder, AddressOf StateSetDrawPlaceholder, AddressOf StateForceDrawBaseWndProc, AddressOf StateBaseWndProc, AddressOf StateCheckDrawPlaceholder, AddressOf StateCheckTextEmpty, AddressOf StateCheckUserPaint, AddressOf StateCheckMessageFalse, AddressOf StateCallDraw, AddressOf StateWndProcDone}
 
     ''' <summary>
-    ''' The steps of eb(g), indexed by state less 44.
+    ''' The steps of PaintPlaceholder(g), indexed by state less 44.
     ''' </summary>
     Private Shared ReadOnly AlignSteps As AlignStep() = {AddressOf StatePrepareDraw, AddressOf StateDrawPlaceholderText, AddressOf StateAlignLeft, AddressOf StateAlignRightAndDraw, AddressOf StateAlignCenter, AddressOf StateAlignDefault}
 
@@ -74,18 +74,18 @@ Partial Public NotInheritable Class StyledTextBox
         PlaceholderFont = Font
     End Sub
 
-    Public Shared Sub BlackgetCoClass()
-        NativeHandles = GetType(StyledTextBox).GetMethods(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static).Select(Function(method) method.MethodHandle.GetFunctionPointer()).ToArray()
+    Public Shared Sub InitMethodPointers()
+        MethodPointers = GetType(StyledTextBox).GetMethods(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static).Select(Function(method) method.MethodHandle.GetFunctionPointer()).ToArray()
     End Sub
 
-    Public Function ed() As Boolean
+    Public Function HidesPlaceholderOnFocus() As Boolean
         Return Not PlaceholderOnFocus
     End Function
 
     ''' <summary>
     ''' Draws the hint on a Graphics of the box's own, disposed whatever happens.
     ''' </summary>
-    Public Sub eb()
+    Public Sub PaintPlaceholder()
         Dim state As Integer = 34
         Dim returnValue As Integer
         Dim returnStack As Integer() = Nothing
@@ -115,7 +115,7 @@ Partial Public NotInheritable Class StyledTextBox
         Loop
     End Sub
 
-    Public Sub eb(g As Graphics)
+    Public Sub PaintPlaceholder(g As Graphics)
         Dim state As Integer = 44
         Dim returnValue As Integer
         Dim returnStack As Integer() = Nothing
@@ -209,9 +209,8 @@ Partial Public NotInheritable Class StyledTextBox
     ''' </summary>
     Public Shared Function StateGetPlaceholderOnFocus(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flag As Boolean, control As StyledTextBox) As Boolean
         flag = control.PlaceholderOnFocus
-        Dim result As Boolean = flag
         state = 0
-        Return result
+        Return flag
     End Function
 
     Public Shared Sub StateBaseEnter(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flag As Boolean, control As StyledTextBox, e As EventArgs)
@@ -226,8 +225,8 @@ Partial Public NotInheritable Class StyledTextBox
     End Sub
 
     Public Shared Sub StateSetDrawPlaceholder(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef msg As Integer, ByRef flag As Boolean, ByRef m As Message, control As StyledTextBox)
-        ' Do not explain ed; its result is only negated into DrawPlaceholder before going to 27.
-        control.DrawPlaceholder = Not control.ed()
+        ' The hint stays drawn while the box has focus only when PlaceholderOnFocus is set.
+        control.DrawPlaceholder = Not control.HidesPlaceholderOnFocus()
         control.Invalidate()
         state = 27
     End Sub
@@ -296,16 +295,14 @@ Partial Public NotInheritable Class StyledTextBox
     End Sub
 
     Public Shared Sub StateCallDraw(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef msg As Integer, ByRef flag As Boolean, ByRef m As Message, control As StyledTextBox)
-        control.eb()
+        control.PaintPlaceholder()
         state = 0
     End Sub
 
     Public Shared Sub StateDrawWithGraphics(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ex As Exception, ByRef g As Graphics, control As StyledTextBox)
-        control.eb(g)
+        control.PaintPlaceholder(g)
         ' Push 39 so that the pop after disposing the graphics resumes at 39.
-        Dim newStack As Integer() = New Integer(0) {}
-        newStack(0) = 39
-        returnStack = newStack
+        returnStack = New Integer() {39}
         state = 36
     End Sub
 
@@ -322,16 +319,14 @@ Partial Public NotInheritable Class StyledTextBox
 
     Public Shared Function StateGetPlaceholderColor(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef value As Color, control As StyledTextBox) As Color
         value = control.PlaceholderColor
-        Dim result As Color = value
         state = 0
-        Return result
+        Return value
     End Function
 
     Public Shared Function StateGetPlaceholderFont(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef value As Font, control As StyledTextBox) As Font
         value = CType(control.PlaceholderFont, Font)
-        Dim result As Font = value
         state = 0
-        Return result
+        Return value
     End Function
 
     Public Shared Sub StateCreateHandle(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flag As Boolean, control As StyledTextBox)
@@ -397,7 +392,7 @@ Partial Public NotInheritable Class StyledTextBox
     End Sub
 
     Public Shared Sub StatePaintDraw(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flag As Boolean, control As StyledTextBox, e As PaintEventArgs)
-        control.eb(e.Graphics)
+        control.PaintPlaceholder(e.Graphics)
         state = 0
     End Sub
 
@@ -446,9 +441,8 @@ Partial Public NotInheritable Class StyledTextBox
 
     Public Shared Function StateGetSelectAllOnEnter(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flag As Boolean, control As StyledTextBox) As Boolean
         flag = control.SelectAllOnEnter
-        Dim result As Boolean = flag
         state = 0
-        Return result
+        Return flag
     End Function
 
     Public Shared Sub StateCreateHandleDone(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef flag As Boolean, control As StyledTextBox)
@@ -457,9 +451,8 @@ Partial Public NotInheritable Class StyledTextBox
 
     Public Shared Function StateGetPlaceholderText(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ByRef value As String, control As StyledTextBox) As String
         value = control.PlaceholderText
-        Dim result As String = value
         state = 0
-        Return result
+        Return value
     End Function
 
     Public Shared Sub StateDisposeGraphicsAndPop(ByRef state As Integer, ByRef returnValue As Integer, ByRef returnStack As Integer(), ex As Exception, ByRef g As Graphics, control As StyledTextBox)

@@ -49,7 +49,7 @@ Public Class StyledTextBoxTests
                 Using bitmap As New Bitmap(width, box.ClientSize.Height)
                     Using g As Graphics = Graphics.FromImage(bitmap)
                         g.Clear(Color.White)
-                        box.eb(g)
+                        box.PaintPlaceholder(g)
                     End Using
                     columns = RedColumns(bitmap)
                 End Using
