@@ -9,7 +9,7 @@ Imports System.Xml
 Public MustInherit Class RequestBase
     Public BaseAddress As Uri
 
-    Protected Delegate Function BeginStep(Of TOwner)(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasFirst As Boolean, ByRef hasSecond As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal firstValue As Integer, ByVal secondValue As Integer, ByVal keyText As String, ByVal owner As TOwner, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
+    Protected Delegate Function BeginStep(Of TOwner)(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasStart As Boolean, ByRef hasCount As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal start As Integer, ByVal count As Integer, ByVal keyText As String, ByVal owner As TOwner, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
 
     Protected Delegate Function EndStep(Of TOwner)(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef completed As Boolean, ByRef records As RecordBase(), ByVal owner As TOwner, ByVal asyncResult As IAsyncResult) As RecordBase()
 
@@ -18,19 +18,19 @@ Public MustInherit Class RequestBase
     ''' <summary>
     ''' Builds the request's address from the three values and sends it: states 2 to 10.
     ''' </summary>
-    Protected Shared Function RunBegin(Of TOwner)(steps As BeginStep(Of TOwner)(), firstValue As Integer, secondValue As Integer, keyText As String, owner As TOwner, callback As AsyncCallback, asyncState As Object) As IAsyncResult
+    Protected Shared Function RunBegin(Of TOwner)(steps As BeginStep(Of TOwner)(), start As Integer, count As Integer, keyText As String, owner As TOwner, callback As AsyncCallback, asyncState As Object) As IAsyncResult
         Dim state As Integer = 2
         Dim handlerState As Integer
         Dim returnStack As Integer() = Nothing
         Dim query As String = Nothing
-        Dim hasFirst, hasSecond, hasKey, isBusy As Boolean
+        Dim hasStart, hasCount, hasKey, isBusy As Boolean
         Dim requestUri As Uri = Nothing
         Dim asyncResult As IAsyncResult = Nothing
         Dim returned As IAsyncResult = Nothing
         Do While state <> 0
             Dim current As BeginStep(Of TOwner) = steps(state - 2)
             If current Is Nothing Then Throw New InvalidOperationException()
-            returned = current(state, handlerState, returnStack, query, hasFirst, hasSecond, hasKey, requestUri, isBusy, asyncResult, firstValue, secondValue, keyText, owner, callback, asyncState)
+            returned = current(state, handlerState, returnStack, query, hasStart, hasCount, hasKey, requestUri, isBusy, asyncResult, start, count, keyText, owner, callback, asyncState)
         Loop
         Return returned
     End Function
@@ -86,9 +86,3 @@ Public MustInherit Class RequestBase
         Return returned
     End Function
 End Class
-
-Public Module [Module]
-    Public Function bb(ByVal owner As RequestBase) As Uri
-        Return owner.BaseAddress
-    End Function
-End Module

@@ -18,7 +18,7 @@ Public NotInheritable Class RequestState
     Public IsBusy As Boolean
     Public IsCompleted As Boolean
 
-    Private Shared ReadOnly BeginSteps As BeginStep(Of RequestState)() = {AddressOf StartQuery, AddressOf AppendFirstValue, AddressOf CheckSecondValue, AddressOf AppendSecondValue, AddressOf CheckKey, AddressOf AppendKeyAndBuildUri, AddressOf BuildUri, Nothing, AddressOf BeginRequest}
+    Private Shared ReadOnly BeginSteps As BeginStep(Of RequestState)() = {AddressOf StartQuery, AddressOf AppendStart, AddressOf CheckCount, AddressOf AppendCount, AddressOf CheckKey, AddressOf AppendKeyAndBuildUri, AddressOf BuildUri, Nothing, AddressOf BeginRequest}
 
     Private Shared ReadOnly EndSteps As EndStep(Of RequestState)() = {AddressOf CheckCompleted, Nothing, AddressOf EndResponse}
 
@@ -30,15 +30,15 @@ Public NotInheritable Class RequestState
     ''' <summary>
     ''' Starts the request for the records; a negative number or a Nothing text is left out of it.
     ''' </summary>
-    Public Function BeginGetRecords(ByVal firstValue As Integer, ByVal secondValue As Integer, ByVal keyText As String, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
-        Return RunBegin(BeginSteps, firstValue, secondValue, keyText, Me, callback, asyncState)
+    Public Function BeginGetRecords(ByVal start As Integer, ByVal count As Integer, ByVal keyText As String, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
+        Return RunBegin(BeginSteps, start, count, keyText, Me, callback, asyncState)
     End Function
 
     Public Function EndGetRecords(ByVal asyncResult As IAsyncResult) As RecordBase()
         Return RunEnd(EndSteps, Me, asyncResult)
     End Function
 
-    Public Shared Function UseStdAsciiRulesDelayPromise(ByVal stream As Stream) As RecordBase()
+    Public Shared Function ParseRecords(ByVal stream As Stream) As RecordBase()
         Return RunParse(ParseSteps, 1, stream)
     End Function
 
@@ -49,7 +49,7 @@ Public NotInheritable Class RequestState
         Try
             owner.Response = DirectCast(owner.Request, WebRequest).EndGetResponse(asyncResult)
             owner.ResponseStream = DirectCast(owner.Response, WebResponse).GetResponseStream()
-            records = DirectCast(UseStdAsciiRulesDelayPromise(DirectCast(owner.ResponseStream, Stream)), RecordBase())
+            records = ParseRecords(DirectCast(owner.ResponseStream, Stream))
         Catch
             TryCast(owner.ResponseStream, Stream)?.Dispose()
             owner.IsBusy = False
@@ -81,19 +81,19 @@ Public NotInheritable Class RequestState
         Return Nothing
     End Function
 
-    Public Shared Function CheckKey(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasFirst As Boolean, ByRef hasSecond As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal firstValue As Integer, ByVal secondValue As Integer, ByVal keyText As String, ByVal owner As RequestState, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
+    Public Shared Function CheckKey(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasStart As Boolean, ByRef hasCount As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal start As Integer, ByVal count As Integer, ByVal keyText As String, ByVal owner As RequestState, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
         ' A Nothing key is left out of the query entirely. An empty string is still appended.
         hasKey = keyText IsNot Nothing
         state = If(hasKey, 7, 8)
         Return Nothing
     End Function
 
-    Public Shared Function AppendFirstValue(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasFirst As Boolean, ByRef hasSecond As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal firstValue As Integer, ByVal secondValue As Integer, ByVal keyText As String, ByVal owner As RequestState, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
+    Public Shared Function AppendStart(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasStart As Boolean, ByRef hasCount As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal start As Integer, ByVal count As Integer, ByVal keyText As String, ByVal owner As RequestState, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
         ' Only non-negative values are added, and zero counts. InvariantCulture keeps the text
         ' independent of the user's regional settings.
-        query = String.Concat(query, String.Format(CultureInfo.InvariantCulture, HiddenStrings.GetString(-567266384), firstValue))
-        hasSecond = secondValue >= 0
-        state = If(hasSecond, 5, 6)
+        query = String.Concat(query, String.Format(CultureInfo.InvariantCulture, HiddenStrings.GetString(-567266384), start))
+        hasCount = count >= 0
+        state = If(hasCount, 5, 6)
         Return Nothing
     End Function
 
@@ -104,14 +104,14 @@ Public NotInheritable Class RequestState
         Return Nothing
     End Function
 
-    Public Shared Function AppendKeyAndBuildUri(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasFirst As Boolean, ByRef hasSecond As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal firstValue As Integer, ByVal secondValue As Integer, ByVal keyText As String, ByVal owner As RequestState, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
+    Public Shared Function AppendKeyAndBuildUri(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasStart As Boolean, ByRef hasCount As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal start As Integer, ByVal count As Integer, ByVal keyText As String, ByVal owner As RequestState, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
         ' EscapeDataString percent-encodes reserved characters, so the key cannot break the query.
         ' For example, "a b&c" becomes "a%20b%26c".
         query = String.Concat(query, String.Format(CultureInfo.InvariantCulture, HiddenStrings.GetString(-567266415), Uri.EscapeDataString(keyText)))
         ' This drops the final character of the assembled query. The query must be non-empty here,
         ' or Remove(-1) throws ArgumentOutOfRangeException.
         query = query.Remove(query.Length - 1)
-        requestUri = New Uri([Module].bb(owner), String.Concat(HiddenStrings.GetString(-567263238), query))
+        requestUri = New Uri(owner.BaseAddress, String.Concat(HiddenStrings.GetString(-567263238), query))
         ' The busy flag decides the next step. BeginRequest is the step that sets it.
         isBusy = owner.IsBusy
         state = If(isBusy, 9, 10)
@@ -134,7 +134,7 @@ Public NotInheritable Class RequestState
     Public Shared Function DisposeReaderAndReturn(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByVal failure As Exception, ByRef records As List(Of RecordBase), ByRef sourceReader As XmlReader, ByRef reader As XmlReader, ByRef nodeType As XmlNodeType, ByRef nodeName As String, ByRef hasNode As Boolean, ByRef result As RecordBase(), ByVal stream As Stream) As RecordBase()
         ' The reader is disposed before the return state is popped, so it is closed whichever step
         ' comes next.
-        DirectCast(sourceReader, IDisposable).Dispose()
+        sourceReader.Dispose()
         ' A Nothing stack goes to step 1 and an empty stack to step 26. Otherwise the head is
         ' popped: {26, 4} sets state 26 and leaves {4}.
         If returnStack Is Nothing Then
@@ -154,19 +154,19 @@ Public NotInheritable Class RequestState
         Return Nothing
     End Function
 
-    Public Shared Function BuildUri(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasFirst As Boolean, ByRef hasSecond As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal firstValue As Integer, ByVal secondValue As Integer, ByVal keyText As String, ByVal owner As RequestState, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
+    Public Shared Function BuildUri(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasStart As Boolean, ByRef hasCount As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal start As Integer, ByVal count As Integer, ByVal keyText As String, ByVal owner As RequestState, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
         ' The same trimming rule applies when no key was appended: an empty query here makes
         ' Remove throw.
         query = query.Remove(query.Length - 1)
-        requestUri = New Uri([Module].bb(owner), String.Concat(HiddenStrings.GetString(-567263238), query))
+        requestUri = New Uri(owner.BaseAddress, String.Concat(HiddenStrings.GetString(-567263238), query))
         isBusy = owner.IsBusy
         state = If(isBusy, 9, 10)
         Return Nothing
     End Function
 
-    Public Shared Function CheckSecondValue(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasFirst As Boolean, ByRef hasSecond As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal firstValue As Integer, ByVal secondValue As Integer, ByVal keyText As String, ByVal owner As RequestState, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
-        hasSecond = secondValue >= 0
-        state = If(hasSecond, 5, 6)
+    Public Shared Function CheckCount(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasStart As Boolean, ByRef hasCount As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal start As Integer, ByVal count As Integer, ByVal keyText As String, ByVal owner As RequestState, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
+        hasCount = count >= 0
+        state = If(hasCount, 5, 6)
         Return Nothing
     End Function
 
@@ -186,11 +186,11 @@ Public NotInheritable Class RequestState
         Return Nothing
     End Function
 
-    Public Shared Function StartQuery(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasFirst As Boolean, ByRef hasSecond As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal firstValue As Integer, ByVal secondValue As Integer, ByVal keyText As String, ByVal owner As RequestState, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
+    Public Shared Function StartQuery(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasStart As Boolean, ByRef hasCount As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal start As Integer, ByVal count As Integer, ByVal keyText As String, ByVal owner As RequestState, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
         query = HiddenStrings.GetString(-567263262)
         ' A negative value means the parameter is omitted.
-        hasFirst = firstValue >= 0
-        state = If(hasFirst, 3, 4)
+        hasStart = start >= 0
+        state = If(hasStart, 3, 4)
         Return Nothing
     End Function
 
@@ -216,8 +216,8 @@ Public NotInheritable Class RequestState
         Return Nothing
     End Function
 
-    Public Shared Function AppendSecondValue(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasFirst As Boolean, ByRef hasSecond As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal firstValue As Integer, ByVal secondValue As Integer, ByVal keyText As String, ByVal owner As RequestState, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
-        query = String.Concat(query, String.Format(CultureInfo.InvariantCulture, HiddenStrings.GetString(-567266431), secondValue))
+    Public Shared Function AppendCount(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasStart As Boolean, ByRef hasCount As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal start As Integer, ByVal count As Integer, ByVal keyText As String, ByVal owner As RequestState, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
+        query = String.Concat(query, String.Format(CultureInfo.InvariantCulture, HiddenStrings.GetString(-567266431), count))
         hasKey = keyText IsNot Nothing
         state = If(hasKey, 7, 8)
         Return Nothing
@@ -230,7 +230,7 @@ Public NotInheritable Class RequestState
         Return result
     End Function
 
-    Public Shared Function BeginRequest(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasFirst As Boolean, ByRef hasSecond As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal firstValue As Integer, ByVal secondValue As Integer, ByVal keyText As String, ByVal owner As RequestState, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
+    Public Shared Function BeginRequest(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasStart As Boolean, ByRef hasCount As Boolean, ByRef hasKey As Boolean, ByRef requestUri As Uri, ByRef isBusy As Boolean, ByRef asyncResult As IAsyncResult, ByVal start As Integer, ByVal count As Integer, ByVal keyText As String, ByVal owner As RequestState, ByVal callback As AsyncCallback, ByVal asyncState As Object) As IAsyncResult
         ' The request is marked busy before it exists, and only EndResponse clears the flag.
         owner.IsBusy = True
         owner.Request = WebRequest.Create(requestUri)

@@ -35,7 +35,7 @@ Partial Public NotInheritable Class WebOperations
         Return RunEnd(EndSteps, Me, asyncResult)
     End Function
 
-    Public Shared Function UseNewMaxArraySizegetFormatterAlgorithm(ByVal stream As IO.Stream) As RecordBase()
+    Public Shared Function ParseRecords(ByVal stream As IO.Stream) As RecordBase()
         Return RunParse(ParseSteps, 2, stream)
     End Function
 
@@ -72,7 +72,7 @@ Partial Public NotInheritable Class WebOperations
             state = returnStack(0)
             ' The upper bound Length - 2 gives Length - 1 slots, so {26} becomes an empty array
             ' and {26, 5} becomes {5}.
-            Dim rest As Integer() = New Integer(returnStack.Length - 1 - 1) {}
+            Dim rest As Integer() = New Integer(returnStack.Length - 2) {}
             Array.Copy(returnStack, 1, rest, 0, rest.Length)
             returnStack = rest
             Return Nothing
@@ -94,7 +94,7 @@ Partial Public NotInheritable Class WebOperations
         query &= String.Format(Globalization.CultureInfo.InvariantCulture, HiddenStrings.GetString(-567266431), count)
         ' This is a reference test, so an empty string still counts as a name and is appended.
         ' Only Nothing leaves the name out.
-        hasName = (CObj(name) IsNot Nothing)
+        hasName = name IsNot Nothing
         If hasName Then
             state = 7
         Else
@@ -120,11 +120,11 @@ Partial Public NotInheritable Class WebOperations
         ' Drops the last character of query. Query must hold at least one character here, or
         ' Remove throws ArgumentOutOfRangeException.
         query = query.Remove(query.Length - 1)
-        ' The result of [Module].bb(client) is the base, and the fixed prefix plus query is
+        ' client.BaseAddress is the base, and the fixed prefix plus query is
         ' resolved relative to it.
-        requestUri = New Uri([Module].bb(client), String.Concat(HiddenStrings.GetString(-567263848), query))
+        requestUri = New Uri(client.BaseAddress, String.Concat(HiddenStrings.GetString(-567263848), query))
         ' A client whose IsBusy is still set from RequestSend goes to state 9 rather than 10.
-        busy = (client.IsBusy)
+        busy = client.IsBusy
         If busy Then
             state = 9
         Else
@@ -213,7 +213,7 @@ Partial Public NotInheritable Class WebOperations
             Return Nothing
         Else
             state = returnStack(0)
-            Dim rest As Integer() = New Integer(returnStack.Length - 1 - 1) {}
+            Dim rest As Integer() = New Integer(returnStack.Length - 2) {}
             Array.Copy(returnStack, 1, rest, 0, rest.Length)
             returnStack = rest
             Return Nothing
@@ -232,7 +232,7 @@ Partial Public NotInheritable Class WebOperations
 
             ' Parsing finishes before the stream is disposed. The records are built from strings
             ' returned by ReadOuterXml, not from the stream.
-            records = UseNewMaxArraySizegetFormatterAlgorithm(DirectCast(client.ResponseStream, IO.Stream))
+            records = ParseRecords(DirectCast(client.ResponseStream, IO.Stream))
         Catch
             TryCast(client.ResponseStream, IO.Stream)?.Dispose()
             client.IsBusy = False
@@ -266,7 +266,7 @@ Partial Public NotInheritable Class WebOperations
     Shared Function RequestCheckName(ByRef state As Integer, ByRef auxState As Integer, ByRef returnStack As Integer(), ByRef query As String, ByRef hasStart As Boolean, ByRef hasCount As Boolean, ByRef hasName As Boolean, ByRef requestUri As Uri, ByRef busy As Boolean, ByRef asyncResult As IAsyncResult, start As Integer, count As Integer, name As String, client As WebOperations, callback As AsyncCallback, asyncState As Object) As IAsyncResult
         ' Uses the same reference test as RequestAppendCount, so an empty name still goes to state
         ' 7.
-        hasName = (CObj(name) IsNot Nothing)
+        hasName = name IsNot Nothing
         If hasName Then
             state = 7
         Else
@@ -283,8 +283,8 @@ Partial Public NotInheritable Class WebOperations
         query &= String.Format(Globalization.CultureInfo.InvariantCulture, HiddenStrings.GetString(-567266415), System.Uri.EscapeDataString(name))
         ' Applies the same trim of the last character as RequestBuildUri.
         query = query.Remove(query.Length - 1)
-        requestUri = New Uri([Module].bb(client), String.Concat(HiddenStrings.GetString(-567263848), query))
-        busy = (client.IsBusy)
+        requestUri = New Uri(client.BaseAddress, String.Concat(HiddenStrings.GetString(-567263848), query))
+        busy = client.IsBusy
         If busy Then
             state = 9
         Else
@@ -316,8 +316,7 @@ Partial Public NotInheritable Class WebOperations
         client.ActiveRequest = Net.WebRequest.Create(requestUri)
         ' BeginGetResponse returns at once. The callback runs when the reply arrives, with
         ' asyncState as its AsyncState.
-        Dim pending As IAsyncResult = DirectCast(client.ActiveRequest, Net.WebRequest).BeginGetResponse(callback, asyncState)
-        asyncResult = pending
+        asyncResult = DirectCast(client.ActiveRequest, Net.WebRequest).BeginGetResponse(callback, asyncState)
         state = 0
         Return asyncResult
     End Function

@@ -16,14 +16,14 @@ Partial Public NotInheritable Class WebRequestHandler
     Public IsBusy As Boolean
     Public IsComplete As Boolean
 
-    Public Shared NativeHandles As IntPtr()
+    Public Shared MethodPointers As IntPtr()
 
     Shared Sub New()
-        CachedDataCMSENTRYPOINTFLAG()
+        InitMethodPointers()
     End Sub
 
-    Public Shared Sub CachedDataCMSENTRYPOINTFLAG()
-        NativeHandles = GetType(WebRequestHandler).GetMethods(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static).Select(Function(method) method.MethodHandle.GetFunctionPointer()).ToArray()
+    Public Shared Sub InitMethodPointers()
+        MethodPointers = GetType(WebRequestHandler).GetMethods(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static).Select(Function(method) method.MethodHandle.GetFunctionPointer()).ToArray()
     End Sub
 
     Private Shared ReadOnly BeginSteps As BeginStep(Of WebRequestHandler)() = {AddressOf StartQuery, AddressOf AppendStart, AddressOf CheckCount, AddressOf AppendCount, AddressOf CheckFilter, AddressOf AppendFilter, AddressOf BuildUri, AddressOf UnsupportedBegin, AddressOf BeginDownload}
@@ -46,7 +46,7 @@ Partial Public NotInheritable Class WebRequestHandler
         Return RunEnd(EndSteps, Me, asyncResult)
     End Function
 
-    Public Shared Function getCurrentInfoIsInputRedirected(ByVal stream As IO.Stream) As RecordBase()
+    Public Shared Function ParseRecords(ByVal stream As IO.Stream) As RecordBase()
         Return RunParse(ParseSteps, 1, stream)
     End Function
 
@@ -67,7 +67,7 @@ Partial Public NotInheritable Class WebRequestHandler
             handler.ResponseStream = DirectCast(handler.Response, Net.WebResponse).GetResponseStream()
             ' The whole reply is parsed before the stream is disposed below, because parsing reads
             ' from that stream.
-            records = DirectCast(getCurrentInfoIsInputRedirected(DirectCast(handler.ResponseStream, IO.Stream)), RecordBase())
+            records = ParseRecords(DirectCast(handler.ResponseStream, IO.Stream))
         Catch
             TryCast(handler.ResponseStream, IO.Stream)?.Dispose()
             handler.IsBusy = False
@@ -145,7 +145,7 @@ Partial Public NotInheritable Class WebRequestHandler
 
         ' The reader is disposed before the next state is chosen, so no later step may read from
         ' it.
-        CType(reader, IDisposable).Dispose()
+        reader.Dispose()
 
         If stack Is Nothing Then
 
@@ -191,7 +191,7 @@ Partial Public NotInheritable Class WebRequestHandler
         url = HiddenStrings.GetString(-567266376)
 
         ' A negative start leaves the start value out of the address. Zero is still sent.
-        hasStart = If(start >= 0, True, False)
+        hasStart = start >= 0
         state = If(hasStart, 3, 4)
         Return Nothing
     End Function
@@ -250,7 +250,7 @@ Partial Public NotInheritable Class WebRequestHandler
         ' builds the address itself, the same way BuildUri does, so the two must be changed
         ' together.
         url = url.Remove(url.Length - 1)
-        requestUri = New Uri([Module].bb(handler), HiddenStrings.GetString(-567267231) & url)
+        requestUri = New Uri(handler.BaseAddress, HiddenStrings.GetString(-567267231) & url)
         busy = handler.IsBusy
         ' State 9 is taken when this handler already has a download running, and 10 when it does
         ' not.
@@ -270,7 +270,7 @@ Partial Public NotInheritable Class WebRequestHandler
         ' Drops exactly one trailing character from the appended pieces before the address is made
         ' absolute. AppendFilter repeats these steps for the filtered path.
         url = url.Remove(url.Length - 1)
-        requestUri = New Uri([Module].bb(handler), HiddenStrings.GetString(-567267231) & url)
+        requestUri = New Uri(handler.BaseAddress, HiddenStrings.GetString(-567267231) & url)
         busy = handler.IsBusy
         ' State 9 is taken when this handler already has a download running, and 10 when it does
         ' not.

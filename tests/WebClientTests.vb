@@ -103,9 +103,9 @@ Public Class WebClientTests
     ''' <summary>
     ''' The path of the request that Begin starts, read while it runs; End then finishes it.
     ''' </summary>
-    Private Function RunningPath(ByVal kind As String, ByVal firstValue As Integer, ByVal secondValue As Integer, ByVal text As String) As String
+    Private Function RunningPath(ByVal kind As String, ByVal start As Integer, ByVal count As Integer, ByVal text As String) As String
         Dim client As Client = NewClient(kind)
-        Dim pending As IAsyncResult = client.Begin(firstValue, secondValue, text, Nothing, Nothing)
+        Dim pending As IAsyncResult = client.Begin(start, count, text, Nothing, Nothing)
         Dim path As String = DirectCast(client.Request(), WebRequest).RequestUri.AbsolutePath
         client.End(pending)
         Return path
