@@ -26,55 +26,55 @@ Public MustInherit Class RecordBase
     ''' <summary>
     ''' The record's XML as UTF-8.
     ''' </summary>
-    Public Function MemberHoldergetAbbreviatedMonthNames() As MemoryStream
+    Public Function GetXmlStream() As MemoryStream
         Return xmlStream
     End Function
 
-    Public Sub bg(ByVal value As String)
+    Public Sub SetText1(ByVal value As String)
         Text1 = value
     End Sub
 
-    Public Sub bh(ByVal value As String)
+    Public Sub SetText2(ByVal value As String)
         Text2 = value
     End Sub
 
-    Public Sub bi(ByVal value As String)
+    Public Sub SetText3(ByVal value As String)
         Text3 = value
     End Sub
 
-    Public Sub bj(ByVal value As String)
+    Public Sub SetText4(ByVal value As String)
         Text4 = value
     End Sub
 
-    Public Sub bg(ByVal value As Integer?)
+    Public Sub SetNumber1(ByVal value As Integer?)
         Number1 = value
     End Sub
 
-    Public Sub bh(ByVal value As Integer?)
+    Public Sub SetNumber2(ByVal value As Integer?)
         Number2 = value
     End Sub
 
-    Public Sub bi(ByVal value As Integer?)
+    Public Sub SetNumber3(ByVal value As Integer?)
         Number3 = value
     End Sub
 
-    Public Sub bj(ByVal value As Integer?)
+    Public Sub SetNumber4(ByVal value As Integer?)
         Number4 = value
     End Sub
 
-    Public Sub bk(ByVal value As Integer?)
+    Public Sub SetNumber5(ByVal value As Integer?)
         Number5 = value
     End Sub
 
-    Public Sub bl(ByVal value As Integer?)
+    Public Sub SetNumber6(ByVal value As Integer?)
         Number6 = value
     End Sub
 
-    Public Sub bg(ByVal value As Boolean?)
+    Public Sub SetFlag(ByVal value As Boolean?)
         Flag = value
     End Sub
 
-    Public Sub bg(ByVal value As Char?)
+    Public Sub SetLetter(ByVal value As Char?)
         Letter = value
     End Sub
 End Class

@@ -7,31 +7,31 @@ Partial Public NotInheritable Class XmlParseContext
     ''' Each field below has a Shared getter step and a Shared setter step further down. Those steps
     ''' only copy the value and set nextState to 0.
     ''' </summary>
-    Public TokenInformationClassExportAsBit As String
+    Public Text5 As String
 
-    Public ResolveMembergetRNG As Integer
+    Public Number7 As Integer
 
-    Public CommonMusicParentIndex As Integer
+    Public Number8 As Integer
 
-    Public continuationServerSecurity As String
+    Public Text6 As String
 
-    Public getDaylightTransitionEndCreateObjRef As Integer
+    Public Number9 As Integer
 
-    Public TypeLibVarFlagsAuthenticatedUserSid As Integer
+    Public Number10 As Integer
 
-    Public ResumeAsynchronous As String
+    Public Text7 As String
 
-    Public IsLayoutSequentialCreateLink As Integer
+    Public Number11 As Integer
 
-    Public DeferredDisposableLifetimeSetAuditRule As Integer
+    Public Number12 As Integer
 
-    Public setIgnorePersistedDecisionCryptoKeyRights As String
+    Public Text8 As String
 
-    Public getCountAutoResetEvent As Boolean
+    Public Flag2 As Boolean
 
-    Public SzArrayIntroducedMethodEnumerator As Boolean
+    Public Flag3 As Boolean
 
-    Public Shared getUserEntryPointDefaultAlias() As IntPtr
+    Public Shared MethodPointers() As IntPtr
 #End Region
 
 #Region "アプリケーションが使用するメソッドを定義します。"
@@ -39,44 +39,40 @@ Partial Public NotInheritable Class XmlParseContext
     ''' Setter step. Like every getter and setter in this class, it leaves nextState at 0 and does
     ''' not touch the reader or the return stack.
     ''' </summary>
-    Public Shared Sub HMACRIPEMDSystemTime(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext, ByVal value As String)
-        context.ResumeAsynchronous = value
+    Public Shared Sub SetText7(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext, ByVal value As String)
+        context.Text7 = value
         nextState = 0
     End Sub
     ''' <summary>
     ''' Unconditional jump to state 39. No reader or stack state changes here.
     ''' </summary>
-    Public Shared Sub BinaryCrossAppDomainAssemblyTransliteratedEnglish(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
+    Public Shared Sub SkipNode(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
         nextState = 39
     End Sub
-    Public Shared Sub ReRegisterForFinalizeQUOTALIMITS(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
-        ' An EndElement node goes to 30 + 1 * 6 = 36. Any other node type goes to 30.
-        Dim stateValue As Int32 = If(nodeType = System.Xml.XmlNodeType.EndElement, 30 + 1 * 6, 30)
-        nextState = stateValue
+    Public Shared Sub CheckEndElement(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
+        ' An EndElement node goes to 36. Any other node type goes to 30.
+        nextState = If(nodeType = System.Xml.XmlNodeType.EndElement, 36, 30)
     End Sub
-    Public Shared Function TimerSpinLock(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext) As String
-        Dim result As String = context.TokenInformationClassExportAsBit
+    Public Shared Function GetText5(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext) As String
         nextState = 0
-        Return result
+        Return context.Text5
     End Function
-    Public Shared Sub OtherNeutralsD(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext, ByVal value As Int32)
-        context.DeferredDisposableLifetimeSetAuditRule = value
+    Public Shared Sub SetNumber12(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext, ByVal value As Int32)
+        context.Number12 = value
         nextState = 0
     End Sub
-    Public Shared Sub GetMachineStoreForAssemblyOpenScope(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
+    Public Shared Sub SkipEndElement(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
         nextState = 35
     End Sub
-    Public Shared Function RegisterObjectParamWrite(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext) As String
-        Dim result As String = context.setIgnorePersistedDecisionCryptoKeyRights
+    Public Shared Function GetText8(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext) As String
         nextState = 0
-        Return result
+        Return context.Text8
     End Function
-    Public Shared Function CheckSubTreePermissionGetLastAccessTime(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext) As Int32
-        Dim result As Int32 = context.getDaylightTransitionEndCreateObjRef
+    Public Shared Function GetNumber9(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext) As Int32
         nextState = 0
-        Return result
+        Return context.Number9
     End Function
-    Public Shared Sub FinalizationHelperIUnknownConstantAttribute(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
+    Public Shared Sub ClearReader(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
         ' Clears currentReader, so any step that uses it must come after the step that assigns it
         ' again. The return stack is replaced, not pushed onto: pending entries are dropped and
         ' the next pop yields 44.
@@ -84,7 +80,7 @@ Partial Public NotInheritable Class XmlParseContext
         returnStack = New Int32() {44}
         nextState = 41
     End Sub
-    Public Shared Sub getBaseNameLockRecursionException(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
+    Public Shared Sub PopReturnState(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
         ' The stack's top is index 0. A Nothing stack sends control to state 1. An empty stack
         ' sends it to 44.
         If returnStack IsNot Nothing Then
@@ -103,148 +99,140 @@ Partial Public NotInheritable Class XmlParseContext
         End If
         nextState = 1
     End Sub
-    Public Shared Function YearSpaceSeekOrigin(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext) As Boolean
-        Dim result As Boolean = context.getCountAutoResetEvent
+    Public Shared Function GetFlag2(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext) As Boolean
         nextState = 0
-        Return result
+        Return context.Flag2
     End Function
-    Public Shared Function UtcDateTimeCreateAdjustmentRule(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext) As Boolean
-        Dim result As Boolean = context.SzArrayIntroducedMethodEnumerator
+    Public Shared Function GetFlag3(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext) As Boolean
         nextState = 0
-        Return result
+        Return context.Flag3
     End Function
-    Public Shared Sub StoreTransactionOperationModeASCII(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
+    Public Shared Sub LeaveEmptyElement(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
         nextState = 40
     End Sub
-    Public Shared Function ChangeAccessControlUIPermissionAttribute(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext) As String
-        Dim result As String = context.continuationServerSecurity
+    Public Shared Function GetText6(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext) As String
         nextState = 0
-        Return result
+        Return context.Text6
     End Function
-    Public Shared Sub GetTimeSpangetXmlNameSpace(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
+    Public Shared Sub CreateReader(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
         ' Opens a new XmlReader over the stream. If this step runs again, the earlier reader is
         ' overwritten without being disposed. Reading starts at the stream's current position, so
         ' the rewind step must run first if the stream has already been read.
-        reader = System.Xml.XmlReader.Create(context.MemberHoldergetAbbreviatedMonthNames())
+        reader = System.Xml.XmlReader.Create(context.GetXmlStream())
         nextState = 27
     End Sub
-    Public Shared Function BUILDNUMBERInternalModuleBuilder(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext) As Int32
-        Dim result As Int32 = context.TypeLibVarFlagsAuthenticatedUserSid
+    Public Shared Function GetNumber10(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext) As Int32
         nextState = 0
-        Return result
+        Return context.Number10
     End Function
-    Public Shared Sub FullTrustAllsetFieldNames(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
-        ' Uses the same name comparison as TXNNWaitHandle, but this one stores into elementName. A
-        ' match goes to 33, anything else to 32.
+    Public Shared Sub CheckElementName(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
+        ' Uses the same name comparison as CheckEndElementName, but this one stores into
+        ' elementName. A match goes to 33, anything else to 32.
         elementName = currentReader.Name
-        Dim matched As Int32 = If(elementName = HiddenStrings.GetString(-567267210), 1, 0)
-        nextState = If(matched = 1, 32 + 1, 32)
+        nextState = If(elementName = HiddenStrings.GetString(-567267210), 33, 32)
     End Sub
-    Public Shared Sub IsExplicitlyDereferencedgetBufferWidth(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
+    Public Shared Sub LeaveAtEndElement(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
         nextState = 40
     End Sub
-    Public Shared Sub ISOEncodinggetAreAccessRulesProtected(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
+    Public Shared Sub CopyReader(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
         ' Later steps read through currentReader, so it must be set here before any Read or
         ' attribute step runs.
         currentReader = reader
         nextState = 39
     End Sub
-    Public Shared Sub replicasAreQuittingNoThrowOnInvalidTime(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext, ByVal value As Int32)
-        context.TypeLibVarFlagsAuthenticatedUserSid = value
+    Public Shared Sub SetNumber10(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext, ByVal value As Int32)
+        context.Number10 = value
         nextState = 0
     End Sub
-    Public Shared Sub setEventChannelTypeSafeLsaMemoryHandle(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
+    Public Shared Sub ReadAttributes(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
         ' The attributes are read in a fixed order and converted before each call. The conversion
         ' chosen (CInt, CBool, CChar, or a wrap in Integer?, Boolean? or Char?) decides which
         ' overload of the same-named member receives the value. Changing one conversion can route
         ' a value to a different overload.
-        context.en(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567263272))))
-        context.ep(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567263275))))
-        context.bh(New Integer?(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567263302)))))
-        context.bg(currentReader.GetAttribute(HiddenStrings.GetString(-567263349)))
-        context.bg(New Boolean?(CBool(currentReader.GetAttribute(HiddenStrings.GetString(-567263334)))))
-        context.en(CBool(currentReader.GetAttribute(HiddenStrings.GetString(-567264151))))
-        context.ep(CBool(currentReader.GetAttribute(HiddenStrings.GetString(-567264132))))
-        context.bi(New Integer?(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567264180)))))
-        context.bg(New Integer?(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567267251)))))
-        context.bh(currentReader.GetAttribute(HiddenStrings.GetString(-567267322)))
-        context.bl(New Integer?(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567264167)))))
-        context.el(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567264216))))
-        context.en(currentReader.GetAttribute(HiddenStrings.GetString(-567264195)))
-        context.bg(New Char?(CChar(currentReader.GetAttribute(HiddenStrings.GetString(-567267079)))))
-        context.em(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567264253))))
-        context.eq(currentReader.GetAttribute(HiddenStrings.GetString(-567264233)))
-        context.eo(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567264028))))
-        context.bk(New Integer?(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567267271)))))
-        context.bi(currentReader.GetAttribute(HiddenStrings.GetString(-567267275)))
-        context.el(currentReader.GetAttribute(HiddenStrings.GetString(-567264053)))
-        context.bj(currentReader.GetAttribute(HiddenStrings.GetString(-567264060)))
-        context.bj(New Integer?(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567264045)))))
+        context.SetNumber7(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567263272))))
+        context.SetNumber8(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567263275))))
+        context.SetNumber2(New Integer?(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567263302)))))
+        context.SetText1(currentReader.GetAttribute(HiddenStrings.GetString(-567263349)))
+        context.SetFlag(New Boolean?(CBool(currentReader.GetAttribute(HiddenStrings.GetString(-567263334)))))
+        context.SetFlag2(CBool(currentReader.GetAttribute(HiddenStrings.GetString(-567264151))))
+        context.SetFlag3(CBool(currentReader.GetAttribute(HiddenStrings.GetString(-567264132))))
+        context.SetNumber3(New Integer?(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567264180)))))
+        context.SetNumber1(New Integer?(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567267251)))))
+        context.SetText2(currentReader.GetAttribute(HiddenStrings.GetString(-567267322)))
+        context.SetNumber6(New Integer?(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567264167)))))
+        context.SetNumber9(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567264216))))
+        context.SetText5(currentReader.GetAttribute(HiddenStrings.GetString(-567264195)))
+        context.SetLetter(New Char?(CChar(currentReader.GetAttribute(HiddenStrings.GetString(-567267079)))))
+        context.SetNumber10(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567264253))))
+        context.SetText7(currentReader.GetAttribute(HiddenStrings.GetString(-567264233)))
+        context.SetNumber11(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567264028))))
+        context.SetNumber5(New Integer?(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567267271)))))
+        context.SetText3(currentReader.GetAttribute(HiddenStrings.GetString(-567267275)))
+        context.SetText6(currentReader.GetAttribute(HiddenStrings.GetString(-567264053)))
+        context.SetText4(currentReader.GetAttribute(HiddenStrings.GetString(-567264060)))
+        context.SetNumber4(New Integer?(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567264045)))))
         ' GetAttribute does not move the reader, so IsEmptyElement still describes the element
         ' whose attributes were just copied. A non-empty element goes to 35, and a self-closing
         ' one to 34.
         isEmptyElement = currentReader.IsEmptyElement
-        nextState = If(Not isEmptyElement, 34 + 1, 34)
+        nextState = If(Not isEmptyElement, 35, 34)
     End Sub
-    Public Shared Function IReferenceReadOnlyDictionaryHelpers(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext) As Int32
-        Dim result As Int32 = context.ResolveMembergetRNG
+    Public Shared Function GetNumber7(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext) As Int32
         nextState = 0
-        Return result
+        Return context.Number7
     End Function
-    Public Shared Function IdOpsTotalMinutes(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext) As String
-        Dim result As String = context.ResumeAsynchronous
+    Public Shared Function GetText7(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext) As String
         nextState = 0
-        Return result
+        Return context.Text7
     End Function
-    Public Shared Sub BestFitMappingAttributeDigestAlgorithm(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext, ByVal value As Boolean)
-        context.SzArrayIntroducedMethodEnumerator = value
+    Public Shared Sub SetFlag3(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext, ByVal value As Boolean)
+        context.Flag3 = value
         nextState = 0
     End Sub
-    Public Shared Sub SameMachineDefaultString(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
+    Public Shared Sub SkipElement(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
         nextState = 39
     End Sub
-    Public Shared Sub ppStringPOLICYVIEWLOCALINFORMATION(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext, ByVal value As Int32)
-        context.CommonMusicParentIndex = value
+    Public Shared Sub SetNumber8(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext, ByVal value As Int32)
+        context.Number8 = value
         nextState = 0
     End Sub
-    Public Shared Sub GetPrimaryAndSecondaryWindowsRuntimeImportAttribute(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext, ByVal value As Int32)
-        context.getDaylightTransitionEndCreateObjRef = value
+    Public Shared Sub SetNumber9(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext, ByVal value As Int32)
+        context.Number9 = value
         nextState = 0
     End Sub
-    Public Shared Sub TXNNWaitHandle(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
-        ' Compares the current node's name to the same name that FullTrustAllsetFieldNames checks.
+    Public Shared Sub CheckEndElementName(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
+        ' Compares the current node's name to the same name that CheckElementName checks.
         ' A match goes to 38, otherwise 37.
         nodeName = currentReader.Name
-        Dim stateValue As Int32 = If(nodeName = HiddenStrings.GetString(-567267210), 37 + 1, 37)
-        nextState = stateValue
+        nextState = If(nodeName = HiddenStrings.GetString(-567267210), 38, 37)
     End Sub
-    Public Shared Sub SetNumberOfFramesStartingMigrated(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext, ByVal value As Int32)
-        context.IsLayoutSequentialCreateLink = value
+    Public Shared Sub SetNumber11(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext, ByVal value As Int32)
+        context.Number11 = value
         nextState = 0
     End Sub
-    Public Shared Sub NeedToRevertFlushAsync(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
+    Public Shared Sub RewindXml(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
         ' Rewinds the stream to offset 0 so a reader created afterward parses from the first byte.
         ' A stream that cannot seek throws NotSupportedException here.
-        context.MemberHoldergetAbbreviatedMonthNames().Seek(0L, System.IO.SeekOrigin.Begin)
+        context.GetXmlStream().Seek(0L, System.IO.SeekOrigin.Begin)
         nextState = 0
     End Sub
-    Public Shared Sub IDefinitionIdentityTargetTypeToken(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext, ByVal value As Boolean)
-        context.getCountAutoResetEvent = value
+    Public Shared Sub SetFlag2(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext, ByVal value As Boolean)
+        context.Flag2 = value
         nextState = 0
     End Sub
-    Public Shared Sub getImageRuntimeVersionAssemblyMetadataAttribute(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
+    Public Shared Sub ReadElementContent(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
         nextState = 39
     End Sub
-    Public Shared Sub SerializationEventsCacheC(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext, ByVal value As String)
-        context.TokenInformationClassExportAsBit = value
+    Public Shared Sub SetText5(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext, ByVal value As String)
+        context.Text5 = value
         nextState = 0
     End Sub
-    Public Shared Sub BuiltinPerformanceMonitoringUsersSidgetDelegate(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
+    Public Shared Sub DisposeReaderAndReturn(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
         ' Disposes the reader before popping. The reader must have been created by this point,
         ' because a Nothing reader makes this line throw. The pop then follows the same rules as
-        ' getBaseNameLockRecursionException: Nothing goes to state 1, an empty stack goes to 44,
+        ' PopReturnState: Nothing goes to state 1, an empty stack goes to 44,
         ' and otherwise index 0 is taken.
-        CType(reader, IDisposable).Dispose()
+        reader.Dispose()
         If returnStack Is Nothing Then
             nextState = 1
             Exit Sub
@@ -258,50 +246,45 @@ Partial Public NotInheritable Class XmlParseContext
         Array.Copy(returnStack, 1, remaining, 0, remaining.Length)
         returnStack = remaining
     End Sub
-    Public Shared Sub SecurityContextRunDataStateMachineAttribute(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
+    Public Shared Sub ReadNextNode(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
         ' Read returns False once the input is exhausted. The loop then exits to 40 instead of
         ' going back to 28 to check the next node.
         hasRead = currentReader.Read()
-        Dim stateValue As Int32 = If(hasRead, 28, 40)
-        nextState = stateValue
+        nextState = If(hasRead, 28, 40)
     End Sub
-    Public Shared Function LdindIDaylightDate(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext) As Int32
-        Dim result As Int32 = context.DeferredDisposableLifetimeSetAuditRule
+    Public Shared Function GetNumber12(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext) As Int32
         nextState = 0
-        Return result
+        Return context.Number12
     End Function
-    Public Shared Function XmlSyntaxExceptionRuntimeMethodHandle(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext) As Int32
-        Dim result As Int32 = context.IsLayoutSequentialCreateLink
+    Public Shared Function GetNumber11(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext) As Int32
         nextState = 0
-        Return result
+        Return context.Number11
     End Function
-    Public Shared Sub MonthNameStylesPhone(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext, ByVal value As String)
-        context.setIgnorePersistedDecisionCryptoKeyRights = value
+    Public Shared Sub SetText8(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext, ByVal value As String)
+        context.Text8 = value
         nextState = 0
     End Sub
-    Public Shared Sub getXmlNsForClrTypeWithAssemblyIsTerminating(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
+    Public Shared Sub CheckNodeType(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
         nodeType = currentReader.NodeType
-        ' An Element node goes to 29 + 1 * 2 = 31. Every other node type goes to 29.
-        Dim stateValue As Int32 = If(nodeType = System.Xml.XmlNodeType.Element, 29 + 1 * 2, 29)
-        nextState = stateValue
+        ' An Element node goes to 31. Every other node type goes to 29.
+        nextState = If(nodeType = System.Xml.XmlNodeType.Element, 31, 29)
     End Sub
-    Public Shared Sub LdelemagetMessage(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext, ByVal value As String)
-        context.continuationServerSecurity = value
+    Public Shared Sub SetText6(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext, ByVal value As String)
+        context.Text6 = value
         nextState = 0
     End Sub
-    Public Shared Function ArgumentNullByte(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext) As Int32
-        Dim result As Int32 = context.CommonMusicParentIndex
+    Public Shared Function GetNumber8(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext) As Int32
         nextState = 0
-        Return result
+        Return context.Number8
     End Function
-    Public Shared Sub MetadataSectionMvidValueSizeHashElementTransformMetadataSize(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext, ByVal value As Int32)
-        context.ResolveMembergetRNG = value
+    Public Shared Sub SetNumber7(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal context As XmlParseContext, ByVal value As Int32)
+        context.Number7 = value
         nextState = 0
     End Sub
 #End Region
 
     Shared Sub New()
-        getAccessRightTypeEndBuffered()
+        InitMethodPointers()
     End Sub
 
     Private Delegate Sub ParseStep(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
@@ -309,7 +292,7 @@ Partial Public NotInheritable Class XmlParseContext
     ''' <summary>
     ''' The parse steps, indexed by state less 26.
     ''' </summary>
-    Private Shared ReadOnly ParseSteps As ParseStep() = {AddressOf GetTimeSpangetXmlNameSpace, AddressOf ISOEncodinggetAreAccessRulesProtected, AddressOf getXmlNsForClrTypeWithAssemblyIsTerminating, AddressOf ReRegisterForFinalizeQUOTALIMITS, AddressOf BinaryCrossAppDomainAssemblyTransliteratedEnglish, AddressOf FullTrustAllsetFieldNames, AddressOf SameMachineDefaultString, AddressOf setEventChannelTypeSafeLsaMemoryHandle, AddressOf StoreTransactionOperationModeASCII, AddressOf getImageRuntimeVersionAssemblyMetadataAttribute, AddressOf TXNNWaitHandle, AddressOf GetMachineStoreForAssemblyOpenScope, AddressOf IsExplicitlyDereferencedgetBufferWidth, AddressOf SecurityContextRunDataStateMachineAttribute, AddressOf FinalizationHelperIUnknownConstantAttribute, AddressOf BuiltinPerformanceMonitoringUsersSidgetDelegate, AddressOf getBaseNameLockRecursionException, AddressOf getBaseNameLockRecursionException}
+    Private Shared ReadOnly ParseSteps As ParseStep() = {AddressOf CreateReader, AddressOf CopyReader, AddressOf CheckNodeType, AddressOf CheckEndElement, AddressOf SkipNode, AddressOf CheckElementName, AddressOf SkipElement, AddressOf ReadAttributes, AddressOf LeaveEmptyElement, AddressOf ReadElementContent, AddressOf CheckEndElementName, AddressOf SkipEndElement, AddressOf LeaveAtEndElement, AddressOf ReadNextNode, AddressOf ClearReader, AddressOf DisposeReaderAndReturn, AddressOf PopReturnState, AddressOf PopReturnState}
 
     ''' <summary>
     ''' Reads the record's fields from the attributes of its element. An exception while the reader
@@ -329,7 +312,7 @@ Partial Public NotInheritable Class XmlParseContext
         Dim isEmptyElement As Boolean
         Dim nodeName As String = Nothing
         Dim hasRead As Boolean
-        NeedToRevertFlushAsync(nextState, reserved, returnStack, lastError, reader, currentReader, nodeType, elementName, isEmptyElement, nodeName, hasRead, Me)
+        RewindXml(nextState, reserved, returnStack, lastError, reader, currentReader, nodeType, elementName, isEmptyElement, nodeName, hasRead, Me)
         nextState = 26
         Do While nextState <> 44
             If nextState = 1 Then Throw lastError
@@ -343,47 +326,47 @@ Partial Public NotInheritable Class XmlParseContext
         Loop
     End Sub
 
-    Public Shared Sub getAccessRightTypeEndBuffered()
-        getUserEntryPointDefaultAlias = GetType(XmlParseContext).GetMethods(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static).Select(Function(method) method.MethodHandle.GetFunctionPointer()).ToArray()
+    Public Shared Sub InitMethodPointers()
+        MethodPointers = GetType(XmlParseContext).GetMethods(Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static).Select(Function(method) method.MethodHandle.GetFunctionPointer()).ToArray()
     End Sub
 
-    Public Sub en(ByVal value As Integer)
-        MetadataSectionMvidValueSizeHashElementTransformMetadataSize(0, 0, Nothing, Me, value)
+    Public Sub SetNumber7(ByVal value As Integer)
+        SetNumber7(0, 0, Nothing, Me, value)
     End Sub
 
-    Public Sub ep(ByVal value As Integer)
-        ppStringPOLICYVIEWLOCALINFORMATION(0, 0, Nothing, Me, value)
+    Public Sub SetNumber8(ByVal value As Integer)
+        SetNumber8(0, 0, Nothing, Me, value)
     End Sub
 
-    Public Sub el(ByVal value As Integer)
-        GetPrimaryAndSecondaryWindowsRuntimeImportAttribute(0, 0, Nothing, Me, value)
+    Public Sub SetNumber9(ByVal value As Integer)
+        SetNumber9(0, 0, Nothing, Me, value)
     End Sub
 
-    Public Sub em(ByVal value As Integer)
-        replicasAreQuittingNoThrowOnInvalidTime(0, 0, Nothing, Me, value)
+    Public Sub SetNumber10(ByVal value As Integer)
+        SetNumber10(0, 0, Nothing, Me, value)
     End Sub
 
-    Public Sub eo(ByVal value As Integer)
-        SetNumberOfFramesStartingMigrated(0, 0, Nothing, Me, value)
+    Public Sub SetNumber11(ByVal value As Integer)
+        SetNumber11(0, 0, Nothing, Me, value)
     End Sub
 
-    Public Sub en(ByVal value As String)
-        SerializationEventsCacheC(0, 0, Nothing, Me, value)
+    Public Sub SetText5(ByVal value As String)
+        SetText5(0, 0, Nothing, Me, value)
     End Sub
 
-    Public Sub el(ByVal value As String)
-        LdelemagetMessage(0, 0, Nothing, Me, value)
+    Public Sub SetText6(ByVal value As String)
+        SetText6(0, 0, Nothing, Me, value)
     End Sub
 
-    Public Sub eq(ByVal value As String)
-        HMACRIPEMDSystemTime(0, 0, Nothing, Me, value)
+    Public Sub SetText7(ByVal value As String)
+        SetText7(0, 0, Nothing, Me, value)
     End Sub
 
-    Public Sub en(ByVal value As Boolean)
-        IDefinitionIdentityTargetTypeToken(0, 0, Nothing, Me, value)
+    Public Sub SetFlag2(ByVal value As Boolean)
+        SetFlag2(0, 0, Nothing, Me, value)
     End Sub
 
-    Public Sub ep(ByVal value As Boolean)
-        BestFitMappingAttributeDigestAlgorithm(0, 0, Nothing, Me, value)
+    Public Sub SetFlag3(ByVal value As Boolean)
+        SetFlag3(0, 0, Nothing, Me, value)
     End Sub
 End Class
