@@ -58,7 +58,7 @@ Public NotInheritable Class ApplicationHost
     End Sub
 
     Public Shared Sub RunApplication(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByVal failure As Exception, ByVal args As String())
-        KeyPasswordgetDays.CMSUSAGEPATTERNSCOPEMACHINEgetDescription().Run(args)
+        MyProject.Host().Run(args)
         state = 0
     End Sub
 
@@ -80,7 +80,7 @@ Public NotInheritable Class ApplicationHost
     End Sub
 
     Public Shared Sub CreateMainForm(ByRef state As Integer, ByRef handlerState As Integer, ByRef returnStack As Integer(), ByVal app As ApplicationHost)
-        app.MainForm = DirectCast(KeyPasswordgetDays.fy().ga(), Form)
+        app.MainForm = My.Forms.MainForm
         state = 0
     End Sub
 End Class

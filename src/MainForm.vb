@@ -1,26 +1,26 @@
 Partial Public Class MainForm
-    Dim SecondCount As Integer
-    Dim FirstCount As Integer
-    Dim ThirdCount As Integer
+    Dim SubtractCount As Integer
+    Dim AddCount As Integer
+    Dim TakeCount As Integer
     ''' <summary>
     ''' Decimal keeps amounts exact: 0.1 + 0.2 gives 0.3, not a binary approximation.
     ''' </summary>
-    Dim FirstValue As Decimal
+    Dim Balance As Decimal
     Dim SecondValue As Decimal
 
     ''' <summary>
-    ''' Returns the result without storing it; FirstValue changes only if the caller assigns it.
+    ''' Returns the result without storing it; Balance changes only if the caller assigns it.
     ''' </summary>
     Private Function AddAmount(ByVal value As Decimal) As Decimal
-        AddAmount = FirstValue + value
+        AddAmount = Balance + value
     End Function
 
     Private Function SubtractAmount(ByVal value As Decimal) As Decimal
-        SubtractAmount = FirstValue - value
+        SubtractAmount = Balance - value
     End Function
 
     Private Function TakeAmount(ByVal value As Decimal) As Decimal
-        TakeAmount = FirstValue - value
+        TakeAmount = Balance - value
     End Function
 
     ''' <summary>
@@ -35,16 +35,16 @@ Partial Public Class MainForm
             Return
         End If
         If RadioButton1.Checked Then
-            FirstValue = AddAmount(amount)
-            FirstCount += 1
+            Balance = AddAmount(amount)
+            AddCount += 1
         ElseIf RadioButton2.Checked Then
-            FirstValue = SubtractAmount(amount)
-            SecondCount += 1
+            Balance = SubtractAmount(amount)
+            SubtractCount += 1
         ElseIf RadioButton3.Checked Then
-            FirstValue = TakeAmount(amount)
-            ThirdCount += 1
+            Balance = TakeAmount(amount)
+            TakeCount += 1
         End If
-        OutputBox.Text = FirstValue.ToString("")
+        OutputBox.Text = Balance.ToString("")
     End Sub
 
     Private Sub ClearButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ClearButton.Click
@@ -61,8 +61,8 @@ Partial Public Class MainForm
     Private Sub StatisticsMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles StatisticsMenuItem.Click
         Dim message As String
         ' A zero total shows the short message instead of the counts.
-        If FirstValue <> 0 Then
-            message = "" & FirstCount.ToString() & Environment.NewLine & "" & SecondCount.ToString() & Environment.NewLine & "" & ThirdCount.ToString() & Environment.NewLine & Environment.NewLine & "" & FirstValue.ToString("")
+        If Balance <> 0 Then
+            message = "" & AddCount.ToString() & Environment.NewLine & "" & SubtractCount.ToString() & Environment.NewLine & "" & TakeCount.ToString() & Environment.NewLine & Environment.NewLine & "" & Balance.ToString("")
             MessageBox.Show(message, "", MessageBoxButtons.OK)
         Else
             message = ""

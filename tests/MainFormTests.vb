@@ -42,8 +42,8 @@ Public Class MainFormTests
                 Assert.True(form.InputTextBox.Focused)
                 Assert.Equal(amount, form.InputTextBox.SelectedText)
             Next
-            Dim firstCount As FieldInfo = GetType(MainForm).GetField("FirstCount", BindingFlags.NonPublic Or BindingFlags.Instance)
-            Assert.Equal(1, firstCount.GetValue(form))
+            Dim addCount As FieldInfo = GetType(MainForm).GetField("AddCount", BindingFlags.NonPublic Or BindingFlags.Instance)
+            Assert.Equal(1, addCount.GetValue(form))
         End Using
     End Sub
 
