@@ -145,32 +145,30 @@ Partial Public NotInheritable Class XmlParseContext
         nextState = 0
     End Sub
     Public Shared Sub ReadAttributes(ByRef nextState As Int32, ByRef reserved As Int32, ByRef returnStack As Int32(), ByVal lastError As System.Exception, ByRef reader As System.Xml.XmlReader, ByRef currentReader As System.Xml.XmlReader, ByRef nodeType As System.Xml.XmlNodeType, ByRef elementName As String, ByRef isEmptyElement As Boolean, ByRef nodeName As String, ByRef hasRead As Boolean, ByVal context As XmlParseContext)
-        ' The attributes are read in a fixed order and converted before each call. The conversion
-        ' chosen (CInt, CBool, CChar, or a wrap in Integer?, Boolean? or Char?) decides which
-        ' overload of the same-named member receives the value. Changing one conversion can route
-        ' a value to a different overload.
+        ' The attributes are read in a fixed order and converted (CInt, CBool, CChar) to the type of
+        ' the field that each setter fills.
         context.SetNumber7(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567263272))))
         context.SetNumber8(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567263275))))
-        context.SetNumber2(New Integer?(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567263302)))))
+        context.SetNumber2(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567263302))))
         context.SetText1(currentReader.GetAttribute(HiddenStrings.GetString(-567263349)))
-        context.SetFlag(New Boolean?(CBool(currentReader.GetAttribute(HiddenStrings.GetString(-567263334)))))
+        context.SetFlag(CBool(currentReader.GetAttribute(HiddenStrings.GetString(-567263334))))
         context.SetFlag2(CBool(currentReader.GetAttribute(HiddenStrings.GetString(-567264151))))
         context.SetFlag3(CBool(currentReader.GetAttribute(HiddenStrings.GetString(-567264132))))
-        context.SetNumber3(New Integer?(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567264180)))))
-        context.SetNumber1(New Integer?(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567267251)))))
+        context.SetNumber3(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567264180))))
+        context.SetNumber1(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567267251))))
         context.SetText2(currentReader.GetAttribute(HiddenStrings.GetString(-567267322)))
-        context.SetNumber6(New Integer?(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567264167)))))
+        context.SetNumber6(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567264167))))
         context.SetNumber9(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567264216))))
         context.SetText5(currentReader.GetAttribute(HiddenStrings.GetString(-567264195)))
-        context.SetLetter(New Char?(CChar(currentReader.GetAttribute(HiddenStrings.GetString(-567267079)))))
+        context.SetLetter(CChar(currentReader.GetAttribute(HiddenStrings.GetString(-567267079))))
         context.SetNumber10(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567264253))))
         context.SetText7(currentReader.GetAttribute(HiddenStrings.GetString(-567264233)))
         context.SetNumber11(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567264028))))
-        context.SetNumber5(New Integer?(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567267271)))))
+        context.SetNumber5(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567267271))))
         context.SetText3(currentReader.GetAttribute(HiddenStrings.GetString(-567267275)))
         context.SetText6(currentReader.GetAttribute(HiddenStrings.GetString(-567264053)))
         context.SetText4(currentReader.GetAttribute(HiddenStrings.GetString(-567264060)))
-        context.SetNumber4(New Integer?(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567264045)))))
+        context.SetNumber4(CInt(currentReader.GetAttribute(HiddenStrings.GetString(-567264045))))
         ' GetAttribute does not move the reader, so IsEmptyElement still describes the element
         ' whose attributes were just copied. A non-empty element goes to 35, and a self-closing
         ' one to 34.
