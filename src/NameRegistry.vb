@@ -1,7 +1,8 @@
 Partial Public NotInheritable Class NameRegistry
 
     ''' <summary>
-    ''' The Equals steps compare only the name and the CRC, so Length and Data play no part in equality.
+    ''' The Equals steps compare only the name and the CRC, so Length and Data play no part in
+    ''' equality.
     ''' </summary>
     Public Length As UInteger
     Public Name As String

@@ -837,7 +837,7 @@ Partial Public NotInheritable Class StreamHelpers
         As Boolean
 
         index += 1
-        ' index past lastIndex gives 14, otherwise -4 + 14 = 10. index runs from 0 to lastIndex
+        ' index past lastIndex gives 14, otherwise 10. index runs from 0 to lastIndex
         ' inclusive, so all eight bytes are compared when every byte matches.
         nextState = If(index > lastIndex, 14, 10)
         Return False
