@@ -120,8 +120,7 @@ Partial Public NotInheritable Class WebOperations
         ' Drops the last character of query. Query must hold at least one character here, or
         ' Remove throws ArgumentOutOfRangeException.
         query = query.Remove(query.Length - 1)
-        ' client.BaseAddress is the base, and the fixed prefix plus query is
-        ' resolved relative to it.
+        ' client.BaseAddress is the base, and the fixed prefix plus query is resolved relative to it.
         requestUri = New Uri(client.BaseAddress, String.Concat(HiddenStrings.GetString(-567263848), query))
         ' A client whose IsBusy is still set from RequestSend goes to state 9 rather than 10.
         busy = client.IsBusy
